@@ -64,7 +64,7 @@ Partial Public Class mFrmSK0722
             'ヘッダー処理
             .CntHP.mcntHP_Init()
             .CntHP.mcntHP_NAME(0) = gHeaderTitle
-            .CntHP.mcntHP_NAME(1) = gstrName
+            .CntHP.mcntHP_NAME(1) = gstrIni名称
             .CntHP.mcntHP_NAME(2) = gstrVER
             .CntHP.mcntHP_NAME(3) = "店舗番号:"
             ' "####0" gives no leading zeros and at least one digit, so 0 shows as "0" and 12 as

@@ -413,7 +413,7 @@ Partial Public Class mFrmSK0722
                 Case 12
 
                     '実行処理
-                    Call Sub処理実行()
+                    If fnc実行条件チェック() Then Call Sub処理実行()
 
             End Select
 
