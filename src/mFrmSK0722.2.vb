@@ -19,6 +19,8 @@ Partial Public Class mFrmSK0722
     Private Sub FrmSK0722_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         Dim ii As Integer
+        ' Load で閉じた時（画面定義が読めない時）は範囲画面を出さない
+        If gFrmプリント範囲 Is Nothing Then Exit Sub
 
         ' Create and configure the child form.
         With gFrmプリント範囲

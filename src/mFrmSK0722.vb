@@ -384,6 +384,8 @@ Partial Public Class mFrmSK0722
         End With
         mstrCommand = Command()
         subXml_画面定義_Read()
+        ' 画面定義が読めずに閉じた時は、解放済みの共通オブジェクトを使わずに終える
+        If gobjCommDB Is Nothing Then Exit Sub
         ' Clearing first keeps values from an earlier fetch out of the record before the company
         ' is set.
         gobjSystm.subシステム_Clear_All()

@@ -9,65 +9,29 @@ Namespace Frmプリント範囲
     ''' <summary>One item of the screen definition (slot 0 is the title).</summary>
     Public Structure udt項目Data
         Public mstrName As String
-        Public mintFlag As Integer              '1:表示
-        Public mintKey As Integer
-        Public mintPosX As Integer
-        Public mintPosY As Integer
-        Public mintIndex As Integer
-        Public mintTabStop As Integer
-        Public mintHome As Integer
-        Public mintOrder As Integer
-        Public mintNoteFlag As Integer          '2:日付
+        Public mintFlag As Integer                      '1:表示
+        Public mintKey, mintPosX, mintPosY, mintIndex, mintTabStop, mintHome, mintOrder As Integer
+        Public mintNoteFlag As Integer                  '2:日付
         Public mstrNoteContents As String
-        Public mintToTxtFlag As Integer         '1:To 有り
-        Public mstrInitFrom As String           '文字項目(品番)の初期値
-        Public mstrInitTo As String
-        Public mlngInitFrom As Long             '数値項目の初期値・範囲
-        Public mlngInitTo As Long
-        Public mintNnsMaxByte As Integer
-        Public mintCopyFlag As Integer
-        Public mstrMemo1 As String              '入力案内
-        Public mstrMemo2 As String
+        Public mintToTxtFlag As Integer                 '1:To 有り
+        Public mstrInitFrom, mstrInitTo As String       '文字項目(品番)の初期値
+        Public mlngInitFrom, mlngInitTo As Long         '数値項目の初期値・範囲
+        Public mintNnsMaxByte, mintCopyFlag As Integer
+        Public mstrMemo1, mstrMemo2 As String           'Memo1:入力案内
     End Structure
 
     ''' <summary>A check-box or radio group: its group box and up to six boxes.</summary>
     Public Structure udtボックス項目Data
         Public mintFlag As Integer              '1:表示
         Public mstrGbxNm As String
-        Public mintLocationX As Integer
-        Public mintLocationY As Integer
-        Public mintSizeWidth As Integer
-        Public mintSizeHeight As Integer
-        Public mblnchkNm1Flag As Boolean
-        Public mintchkNm1_X As Integer
-        Public mintchkNm1_Y As Integer
-        Public mstrchkNm1 As String
-        Public mblnchkNm1_Chk As Boolean
-        Public mblnchkNm2Flag As Boolean
-        Public mintchkNm2_X As Integer
-        Public mintchkNm2_Y As Integer
-        Public mstrchkNm2 As String
-        Public mblnchkNm2_Chk As Boolean
-        Public mblnchkNm3Flag As Boolean
-        Public mintchkNm3_X As Integer
-        Public mintchkNm3_Y As Integer
-        Public mstrchkNm3 As String
-        Public mblnchkNm3_Chk As Boolean
-        Public mblnchkNm4Flag As Boolean
-        Public mintchkNm4_X As Integer
-        Public mintchkNm4_Y As Integer
-        Public mstrchkNm4 As String
-        Public mblnchkNm4_Chk As Boolean
-        Public mblnchkNm5Flag As Boolean
-        Public mintchkNm5_X As Integer
-        Public mintchkNm5_Y As Integer
-        Public mstrchkNm5 As String
-        Public mblnchkNm5_Chk As Boolean
-        Public mblnchkNm6Flag As Boolean
-        Public mintchkNm6_X As Integer
-        Public mintchkNm6_Y As Integer
-        Public mstrchkNm6 As String
-        Public mblnchkNm6_Chk As Boolean
+        Public mintLocationX, mintLocationY, mintSizeWidth, mintSizeHeight As Integer
+        ' box n (1-6): shown, position in the group, caption, checked
+        Public mblnchkNm1Flag As Boolean, mintchkNm1_X, mintchkNm1_Y As Integer, mstrchkNm1 As String, mblnchkNm1_Chk As Boolean
+        Public mblnchkNm2Flag As Boolean, mintchkNm2_X, mintchkNm2_Y As Integer, mstrchkNm2 As String, mblnchkNm2_Chk As Boolean
+        Public mblnchkNm3Flag As Boolean, mintchkNm3_X, mintchkNm3_Y As Integer, mstrchkNm3 As String, mblnchkNm3_Chk As Boolean
+        Public mblnchkNm4Flag As Boolean, mintchkNm4_X, mintchkNm4_Y As Integer, mstrchkNm4 As String, mblnchkNm4_Chk As Boolean
+        Public mblnchkNm5Flag As Boolean, mintchkNm5_X, mintchkNm5_Y As Integer, mstrchkNm5 As String, mblnchkNm5_Chk As Boolean
+        Public mblnchkNm6Flag As Boolean, mintchkNm6_X, mintchkNm6_Y As Integer, mstrchkNm6 As String, mblnchkNm6_Chk As Boolean
     End Structure
 
     Public Structure udtCommandData
@@ -291,7 +255,7 @@ Namespace Frmプリント範囲
         End Function
 
         Private Shared Sub subBox_Chk(ByRef udt As udtボックス項目Data, ByVal intN As Integer, ByVal blnChk As Boolean)
-            Select Case intN        '(a boxed copy set by reflection is copied again by VB, so plainly)
+            Select Case intN        '(plainly: VB would copy a boxed structure again before a reflection SetValue)
                 Case 1 : udt.mblnchkNm1_Chk = blnChk
                 Case 2 : udt.mblnchkNm2_Chk = blnChk
                 Case 3 : udt.mblnchkNm3_Chk = blnChk

@@ -47,28 +47,35 @@ Public Module Driver
             Console.WriteLine("TIMEOUT " & String.Join(";", mstrSteps.ToArray()))
             Environment.Exit(2)
         End If
-        If mstrSteps.Count = 0 Then Exit Sub
-        If fncStep(mstrSteps.Peek()) Then
-            mstrSteps.Dequeue()
-            mintWait = 0
+        ' 手順は BeginInvoke で行う：手順が開いたダイアログの中でも Tick が続くように
+        If mstrSteps.Count > 0 AndAlso Application.OpenForms.Count > 0 Then
+            Application.OpenForms(0).BeginInvoke(New MethodInvoker(AddressOf subStep))
         End If
     End Sub
 
-    ''' <summary>1手順を行う。対象のフォームがまだ無ければ False</summary>
-    Private Function fncStep(ByVal strStep As String) As Boolean
+    Private Sub subStep()
+        If mstrSteps.Count = 0 OrElse Not fncReady(mstrSteps.Peek()) Then Exit Sub
+        mintWait = 0
+        subDo(mstrSteps.Dequeue())
+    End Sub
+
+    ''' <summary>手順の対象のフォームが有るか</summary>
+    Private Function fncReady(ByVal strStep As String) As Boolean
+        If strStep = "msg" Then Return fncForm("MessageBox") IsNot Nothing
+        If strStep.StartsWith("pw=") Then Return fncForm("mFrmPassWord") IsNot Nothing
+        Return fncFront() IsNot Nothing AndAlso fncForm("mFrmPassWord") Is Nothing AndAlso fncForm("MessageBox") Is Nothing
+    End Function
+
+    Private Sub subDo(ByVal strStep As String)
         Dim frm As Form = fncFront()
         If strStep = "msg" Then
             frm = fncForm("MessageBox")
-            If frm Is Nothing Then Return False
-            Console.WriteLine("MSGBOX:" & String.Join(" ", fncTexts(frm).ToArray()))
-            frm.Close()
+            Console.WriteLine("MSGBOX:" & CStr(frm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm)))
+            fncControls(frm).OfType(Of Button)().First().PerformClick()
         ElseIf strStep.StartsWith("pw=") Then
             frm = fncForm("mFrmPassWord")
-            If frm Is Nothing Then Return False
             fncControls(frm).OfType(Of TextBox)().First().Text = strStep.Substring(3)
             CType(frm.AcceptButton, Button).PerformClick()
-        ElseIf frm Is Nothing OrElse fncForm("mFrmPassWord") IsNot Nothing Then
-            Return False
         ElseIf strStep = "report" Then
             subReport(frm)
         ElseIf strStep.Contains("=") Then
@@ -81,8 +88,7 @@ Public Module Driver
             If strStep.StartsWith("^") Then keyData = keyData Or Keys.Control
             subInvoke(frm, "OnKeyDown", New KeyEventArgs(keyData))
         End If
-        Return True
-    End Function
+    End Sub
 
     Private Function fncControls(ByVal ctl As Control) As List(Of Control)
         Dim lst As New List(Of Control)
@@ -93,21 +99,21 @@ Public Module Driver
         Return lst
     End Function
 
-    Private Function fncTexts(ByVal ctl As Control) As List(Of String)
-        Return fncControls(ctl).Where(Function(c) TypeOf c Is Label).Select(Function(c) c.Text).ToList()
-    End Function
-
     Private Sub subReport(ByVal frm As Form)
-        Dim objFrm As Object = frm
+        ' 設定画面のパネルは Friend なので、リフレクションで取る
+        Dim flg As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
+        Dim hp As cntHaedPanel86.cntHeadPanel86 = CType(frm.GetType().GetProperty("CntHP", flg).GetValue(frm), cntHaedPanel86.cntHeadPanel86)
+        Dim fp As cntFkeyPanel86.cntFkeyPanel86 = CType(frm.GetType().GetProperty("CntFP", flg).GetValue(frm), cntFkeyPanel86.cntFkeyPanel86)
         Console.WriteLine("TITLE:" & frm.Text)
-        For Each de As DictionaryEntry In CType(objFrm.CntHP.mcntHP_NAME, Hashtable)
+        For Each de As DictionaryEntry In hp.mcntHP_NAME
             Console.WriteLine("HP" & de.Key.ToString() & ":" & CStr(de.Value))
         Next
         For ii As Integer = 1 To 24
-            If objFrm.CntFP.mcntFPintF_FUNC(ii) Then Console.WriteLine("KEY" & ii & ":" & objFrm.CntFP.mcntFPstrB_NAME(ii))
+            If fp.mcntFPintF_FUNC(ii) Then Console.WriteLine("KEY" & ii & ":" & fp.mcntFPstrB_NAME(ii))
         Next
-        Console.WriteLine("MSG:" & CStr(objFrm.CntFP.mcntFPstrMsg))
+        Console.WriteLine("MSG:" & fp.mcntFPstrMsg)
         If TypeOf frm Is Frmプリント範囲.mFrmプリント範囲 Then
+            Dim objFrm As Frmプリント範囲.mFrmプリント範囲 = CType(frm, Frmプリント範囲.mFrmプリント範囲)
             Console.WriteLine("ERR:" & objFrm.mblnERR_On & " CANCEL:" & objFrm.mblnChk_Cancel)
             For Each box As ButtonBase In fncControls(frm).OfType(Of ButtonBase)()
                 If TypeOf box Is CheckBox AndAlso CType(box, CheckBox).Checked OrElse TypeOf box Is RadioButton AndAlso CType(box, RadioButton).Checked Then

@@ -7,6 +7,7 @@
 
     <Test()> Public Sub Start_ShowsRangeScreenWithHeaderAndKeys_F1Closes()
         Dim app As New App
+        app.SetIni("Xml担当者", "1")
         Dim strOut As String = app.Drive("report;F1")
         StringAssert.Contains("HP0:在庫取得・最終仕入", strOut)
         StringAssert.Contains("HP1:本部", strOut)
@@ -18,6 +19,7 @@
         StringAssert.Contains("KEY12:実行", strOut)
         StringAssert.Contains("EXIT", strOut)
         Assert.AreEqual(0, app.ExitCode)
+        Assert.AreEqual("00001", app.Ini("Xml担当者"))
         Assert.That(File.Exists(Path.Combine(app.Dir, "INI", "SK0722_現在在庫取得.xml")))
     End Sub
 End Class
