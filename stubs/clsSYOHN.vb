@@ -161,12 +161,13 @@ Namespace clsSYOHN
                              "KAISYA", mintKaisya, "TENPO", intTenpo, "CD", mlngCd).Rows.Count > 0
         End Function
 
-        ''' <summary>店舗範囲の在庫（ZKOSU, ZDKEI, ZUKEI）を 0 にする</summary>
+        ''' <summary>店舗範囲の在庫（ZKOSU, ZDKEI, ZUKEI）を 0 にする。店舗固定時の店舗 0（共通の行）は範囲が 0 だけの時のみ</summary>
         Public Function Fnc商品在庫_初期化() As Boolean
             Try
                 fncExecute("UPDATE SYOHN SET ZKOSU = 0, ZDKEI = 0, ZUKEI = 0, TNMTNO = :TNMTNO, PGMID = :PGMID " & _
-                           "WHERE KAISYA = :KAISYA AND TENPO BETWEEN :S AND :E", _
-                           "TNMTNO", mudtSYOHN(0).mintTNMTNO, "PGMID", mudtSYOHN(0).mstrPGMID, "KAISYA", mintKaisya, "S", mintTenpo_S, "E", mintTenpo_E)
+                           "WHERE KAISYA = :KAISYA AND TENPO BETWEEN :S AND :E AND (TENPO <> 0 OR :E = 0 OR :LOCK = 0)", _
+                           "TNMTNO", mudtSYOHN(0).mintTNMTNO, "PGMID", mudtSYOHN(0).mstrPGMID, "KAISYA", mintKaisya, "S", mintTenpo_S, "E", mintTenpo_E, _
+                           "LOCK", mintSyohnTenpoLock)
             Catch ex As Exception
                 Return False
             End Try
