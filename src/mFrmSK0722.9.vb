@@ -65,8 +65,8 @@ Partial Public Class mFrmSK0722
                 OraTrn = mcnnMate.BeginTransaction()
                 .mtrnOracle = OraTrn
                 gobjLastSiire.mtrnOracle = OraTrn
-                ' Resets flags 0 to 80 once, before the loop. Inside the loop flags are only ever
-                ' set to True.
+                ' Resets flags 0 to 80 once, before the loop. Inside the loop the DKINS and DKIN
+                ' flags are set again for each row.
                 For intCo = 0 To 80
                     .mbln有効(intCo) = False
                 Next
@@ -87,12 +87,14 @@ Partial Public Class mFrmSK0722
                     .mudtSYOHN(0).mdecUKINS = Row.Item("UKINS")
                     .mudtSYOHN(0).mdecUKIN = Row.Item("UKIN")
                     If CDec(Row.Item("DKINS")) = 0 Then
+                        .mbln有効(C_サイズF) = False
                     Else
                         .mbln有効(C_サイズF) = True
                         .mudtSYOHN(0).mdecDKINS = Row.Item("DKINS")
                     End If
 
                     If CDec(Row.Item("DKIN")) = 0 Then
+                        .mbln有効(C_サイズT) = False
                     Else
                         .mbln有効(C_サイズT) = True
                         .mudtSYOHN(0).mdecDKIN = Row.Item("DKIN")
