@@ -14,7 +14,7 @@ export DISPLAY=:$n
 sleep 1
 cd "$root/tests/SK0722.Tests/bin/Debug/net48"
 set +e
-mono ~/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe SK0722.Tests.exe --noheader --result=TestResult.xml 2>&1 | tee /tmp/sk0722-tests.txt
+mono ~/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe SK0722.Tests.exe --noheader --inprocess --labels=Before --result=TestResult.xml 2>&1 | tee /tmp/sk0722-tests.txt
 set -e
 line=$(grep -m1 'Test Count:' /tmp/sk0722-tests.txt || echo "Test Count: 0, Passed: 0, Failed: 1")
 passed=$(sed -E 's/.*Passed: ([0-9]+).*/\1/' <<<"$line")
