@@ -180,6 +180,16 @@ Namespace clsCommDB
                 Return cmd.ExecuteNonQuery()
             End Using
         End Function
+
+        ''' <summary>更新系SQLを実行する。エラー時は False</summary>
+        Friend Function fncWrite(ByVal strSQL As String, ByVal ParamArray objPara() As Object) As Boolean
+            Try
+                fncExecute(strSQL, objPara)
+            Catch ex As Exception
+                Return False
+            End Try
+            Return True
+        End Function
     End Class
 
 End Namespace

@@ -191,15 +191,10 @@ Namespace clsBUMON
         ''' <summary>部門の原価率を書く（mtrnOracle の中で）。エラー時は False</summary>
         Public Function Fnc原価率セット() As Boolean
             With mudtBUMON(0)
-                Try
-                    fncExecute("UPDATE BUMON SET GENKARITU = :GENKARITU, KOSDATE = :KOSDATE, KOSTIME = :KOSTIME, TNMTNO = :TNMTNO, PGMID = :PGMID " & _
-                               "WHERE KAISYA = :KAISYA AND CD = :CD", "GENKARITU", .mdecGENKARITU, "KOSDATE", CInt(Format(Now, "yyyyMMdd")), _
-                               "KOSTIME", CInt(Format(Now, "HHmmss")), "TNMTNO", .mintTNMTNO, "PGMID", .mstrPGMID, "KAISYA", .mintKAISYA, "CD", .mintCD)
-                Catch ex As Exception
-                    Return False
-                End Try
+                Return fncWrite("UPDATE BUMON SET GENKARITU = :GENKARITU, KOSDATE = :KOSDATE, KOSTIME = :KOSTIME, TNMTNO = :TNMTNO, PGMID = :PGMID " & _
+                           "WHERE KAISYA = :KAISYA AND CD = :CD", "GENKARITU", .mdecGENKARITU, "KOSDATE", CInt(Format(Now, "yyyyMMdd")), _
+                           "KOSTIME", CInt(Format(Now, "HHmmss")), "TNMTNO", .mintTNMTNO, "PGMID", .mstrPGMID, "KAISYA", .mintKAISYA, "CD", .mintCD)
             End With
-            Return True
         End Function
     End Class
 End Namespace

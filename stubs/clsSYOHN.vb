@@ -133,24 +133,14 @@ Namespace clsSYOHN
                     objPara.Add(fnc列値(mstr列名(ii)))
                 End If
             Next
-            Try
-                fncExecute(strSQL, objPara.ToArray())
-            Catch ex As Exception
-                Return False
-            End Try
-            Return True
+            Return fncWrite(strSQL, objPara.ToArray())
         End Function
 
         ''' <summary>レジへの商品送信（装置）の代わり：送信対象として SOUSIN に記録する</summary>
         Public Function Fnc送信商品ファイル処理(ByVal intKubun As Integer) As Boolean
-            Try
-                fncExecute("INSERT INTO SOUSIN (KAISYA, TENPO, CD, KUBUN, PGMID) VALUES (:KAISYA, :TENPO, :CD, :KUBUN, :PGMID)", _
-                           "KAISYA", mudtSYOHN(0).mintKAISYA, "TENPO", mudtSYOHN(0).mintTENPO, "CD", mudtSYOHN(0).mlngCD, _
-                           "KUBUN", intKubun, "PGMID", mudtSYOHN(0).mstrPGMID)
-            Catch ex As Exception
-                Return False
-            End Try
-            Return True
+            Return fncWrite("INSERT INTO SOUSIN (KAISYA, TENPO, CD, KUBUN, PGMID) VALUES (:KAISYA, :TENPO, :CD, :KUBUN, :PGMID)", _
+                       "KAISYA", mudtSYOHN(0).mintKAISYA, "TENPO", mudtSYOHN(0).mintTENPO, "CD", mudtSYOHN(0).mlngCD, _
+                       "KUBUN", intKubun, "PGMID", mudtSYOHN(0).mstrPGMID)
         End Function
 
         ''' <summary>商品が有り削除されていないか（店舗固定時は店舗 0 の商品）</summary>
@@ -163,15 +153,10 @@ Namespace clsSYOHN
 
         ''' <summary>店舗範囲の在庫（ZKOSU, ZDKEI, ZUKEI）を 0 にする。店舗固定時の店舗 0（共通の行）は範囲が 0 だけの時のみ</summary>
         Public Function Fnc商品在庫_初期化() As Boolean
-            Try
-                fncExecute("UPDATE SYOHN SET ZKOSU = 0, ZDKEI = 0, ZUKEI = 0, TNMTNO = :TNMTNO, PGMID = :PGMID " & _
-                           "WHERE KAISYA = :KAISYA AND TENPO BETWEEN :S AND :E AND (TENPO <> 0 OR :E = 0 OR :LOCK = 0)", _
-                           "TNMTNO", mudtSYOHN(0).mintTNMTNO, "PGMID", mudtSYOHN(0).mstrPGMID, "KAISYA", mintKaisya, "S", mintTenpo_S, "E", mintTenpo_E, _
-                           "LOCK", mintSyohnTenpoLock)
-            Catch ex As Exception
-                Return False
-            End Try
-            Return True
+            Return fncWrite("UPDATE SYOHN SET ZKOSU = 0, ZDKEI = 0, ZUKEI = 0, TNMTNO = :TNMTNO, PGMID = :PGMID " & _
+                       "WHERE KAISYA = :KAISYA AND TENPO BETWEEN :S AND :E AND (TENPO <> 0 OR :E = 0 OR :LOCK = 0)", _
+                       "TNMTNO", mudtSYOHN(0).mintTNMTNO, "PGMID", mudtSYOHN(0).mstrPGMID, "KAISYA", mintKaisya, "S", mintTenpo_S, "E", mintTenpo_E, _
+                       "LOCK", mintSyohnTenpoLock)
         End Function
 
         ''' <summary>行の在庫をその商品へ書く（FLAG が True の行のみ）</summary>
@@ -181,45 +166,31 @@ Namespace clsSYOHN
         End Function
 
         Private Function fnc在庫書込(ByVal drw As DataRow) As Boolean
-            Try
-                fncExecute("UPDATE SYOHN SET ZKOSU = :ZKOSU, ZDKEI = :ZDKEI, ZUKEI = :ZUKEI, TNMTNO = :TNMTNO, PGMID = :PGMID " & _
-                           "WHERE KAISYA = :KAISYA AND TENPO = :TENPO AND CD = :CD", _
-                           "ZKOSU", drw("ZKOSU"), "ZDKEI", drw("ZDKEI"), "ZUKEI", drw("ZUKEI"), "TNMTNO", mudtSYOHN(0).mintTNMTNO, _
-                           "PGMID", mudtSYOHN(0).mstrPGMID, "KAISYA", mintKaisya, "TENPO", drw("TENPO"), "CD", drw("CD"))
-            Catch ex As Exception
-                Return False
-            End Try
-            Return True
+            Return fncWrite("UPDATE SYOHN SET ZKOSU = :ZKOSU, ZDKEI = :ZDKEI, ZUKEI = :ZUKEI, TNMTNO = :TNMTNO, PGMID = :PGMID " & _
+                       "WHERE KAISYA = :KAISYA AND TENPO = :TENPO AND CD = :CD", _
+                       "ZKOSU", drw("ZKOSU"), "ZDKEI", drw("ZDKEI"), "ZUKEI", drw("ZUKEI"), "TNMTNO", mudtSYOHN(0).mintTNMTNO, _
+                       "PGMID", mudtSYOHN(0).mstrPGMID, "KAISYA", mintKaisya, "TENPO", drw("TENPO"), "CD", drw("CD"))
         End Function
 
         ''' <summary>店舗自身の商品行へ在庫を書く。行が無ければ店舗 0 の商品から作る</summary>
         Public Function Fnc店舗固定_処理(ByVal drw As DataRow) As Boolean
-            Try
-                Dim strCols As New List(Of String)
-                Dim strVals As New List(Of String)
-                For Each col As DataColumn In fncSelect("SELECT * FROM SYOHN WHERE 1 = 0").Columns
-                    strCols.Add(col.ColumnName)
-                    strVals.Add(If(col.ColumnName.ToUpper = "TENPO", ":TENPO", col.ColumnName))
-                Next
-                fncExecute("INSERT INTO SYOHN (" & Join(strCols.ToArray(), ", ") & ") SELECT " & Join(strVals.ToArray(), ", ") & _
-                           " FROM SYOHN WHERE KAISYA = :KAISYA AND TENPO = 0 AND CD = :CD AND NOT EXISTS " & _
-                           "(SELECT 1 FROM SYOHN WHERE KAISYA = :KAISYA AND TENPO = :TENPO AND CD = :CD)", _
-                           "TENPO", drw("TENPO"), "KAISYA", mintKaisya, "CD", drw("CD"))
-            Catch ex As Exception
-                Return False
-            End Try
+            Dim strCols As New List(Of String)
+            Dim strVals As New List(Of String)
+            For Each col As DataColumn In fncSelect("SELECT * FROM SYOHN WHERE 1 = 0").Columns
+                strCols.Add(col.ColumnName)
+                strVals.Add(If(col.ColumnName.ToUpper = "TENPO", ":TENPO", col.ColumnName))
+            Next
+            If Not fncWrite("INSERT INTO SYOHN (" & Join(strCols.ToArray(), ", ") & ") SELECT " & Join(strVals.ToArray(), ", ") & _
+                            " FROM SYOHN WHERE KAISYA = :KAISYA AND TENPO = 0 AND CD = :CD AND NOT EXISTS " & _
+                            "(SELECT 1 FROM SYOHN WHERE KAISYA = :KAISYA AND TENPO = :TENPO AND CD = :CD)", _
+                            "TENPO", drw("TENPO"), "KAISYA", mintKaisya, "CD", drw("CD")) Then Return False
             Return fnc在庫書込(drw)
         End Function
 
         ''' <summary>店舗範囲の店舗自身の行（店舗 0 以外）で在庫が 0 のものを消す</summary>
         Public Function Fnc店舗固定_ZeroSyohn_Delete() As Boolean
-            Try
-                fncExecute("DELETE FROM SYOHN WHERE KAISYA = :KAISYA AND TENPO BETWEEN :S AND :E AND TENPO <> 0 " & _
-                           "AND ZKOSU = 0 AND ZDKEI = 0 AND ZUKEI = 0", "KAISYA", mintKaisya, "S", mintTenpo_S, "E", mintTenpo_E)
-            Catch ex As Exception
-                Return False
-            End Try
-            Return True
+            Return fncWrite("DELETE FROM SYOHN WHERE KAISYA = :KAISYA AND TENPO BETWEEN :S AND :E AND TENPO <> 0 " & _
+                       "AND ZKOSU = 0 AND ZDKEI = 0 AND ZUKEI = 0", "KAISYA", mintKaisya, "S", mintTenpo_S, "E", mintTenpo_E)
         End Function
     End Class
 
