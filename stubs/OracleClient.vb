@@ -63,7 +63,7 @@ Namespace System.Data.OracleClient
         End Sub
 
         Public Function BeginTransaction() As OracleTransaction
-            Return New OracleTransaction(Me, Npgsql.BeginTransaction())
+            Return New OracleTransaction(Npgsql.BeginTransaction())
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -77,13 +77,10 @@ Namespace System.Data.OracleClient
     '==========================================================================================
     Public Class OracleTransaction
 
-        Private ReadOnly mcnnConnection As OracleConnection
-
         ' The PostgreSQL transaction that does the work.
         Friend ReadOnly Npgsql As NpgsqlTransaction
 
-        Friend Sub New(ByVal cnn As OracleConnection, ByVal trn As NpgsqlTransaction)
-            mcnnConnection = cnn
+        Friend Sub New(ByVal trn As NpgsqlTransaction)
             Npgsql = trn
         End Sub
 
@@ -94,12 +91,6 @@ Namespace System.Data.OracleClient
         Public Sub Rollback()
             Npgsql.Rollback()
         End Sub
-
-        Public ReadOnly Property Connection() As OracleConnection
-            Get
-                Return mcnnConnection
-            End Get
-        End Property
 
     End Class
 
@@ -206,12 +197,6 @@ Namespace System.Data.OracleClient
                     End If
                 Next
                 Throw New IndexOutOfRangeException(name)
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal i As Integer) As Object
-            Get
-                Return mrdrReader.GetValue(i)
             End Get
         End Property
 
@@ -338,13 +323,6 @@ Namespace System.Data.OracleClient
                 cmd.Dispose()
                 Throw
             End Try
-        End Function
-
-        ' First column of the first row; DBNull.Value for NULL, Nothing when there is no row.
-        Public Function ExecuteScalar() As Object
-            Using cmd As NpgsqlCommand = MakeCommand()
-                Return cmd.ExecuteScalar()
-            End Using
         End Function
 
         ' Nothing to free: each Execute makes and frees its own NpgsqlCommand.
