@@ -7,9 +7,11 @@ root=$(cd "$(dirname "$0")/.." && pwd)
 bash "$root/stubs/setup.sh"
 dotnet build "$root/src/SK0722.vbproj" -nologo -v q
 if [ -z "${DISPLAY:-}" ]; then
-    Xvfb :98 -screen 0 1024x768x24 >/dev/null 2>&1 &
+    n=90
+    while [ -e /tmp/.X$n-lock ]; do n=$((n + 1)); done
+    Xvfb :$n -screen 0 1024x768x24 >/dev/null 2>&1 &
     trap 'kill $!' EXIT
-    export DISPLAY=:98
+    export DISPLAY=:$n
     sleep 1
 fi
 cd "$root/src/bin/Debug/net48"
