@@ -6,13 +6,6 @@ set -euo pipefail
 root=$(cd "$(dirname "$0")/.." && pwd)
 bash "$root/stubs/setup.sh"
 dotnet build "$root/src/SK0722.vbproj" -nologo -v q
-if [ -z "${DISPLAY:-}" ]; then
-    n=90
-    while [ -e /tmp/.X$n-lock ]; do n=$((n + 1)); done
-    Xvfb :$n -screen 0 1024x768x24 >/dev/null 2>&1 &
-    trap 'kill $!' EXIT
-    export DISPLAY=:$n
-    sleep 1
-fi
+[ -n "${DISPLAY:-}" ] || source "$root/stubs/xvfb.sh"
 cd "$root/src/bin/Debug/net48"
 MONO_IOMAP=all mono SK0722.exe "$@"

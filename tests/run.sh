@@ -6,12 +6,7 @@ set -euo pipefail
 root=$(cd "$(dirname "$0")/.." && pwd)
 bash "$root/stubs/setup.sh" sk0722 sk0722test
 dotnet build "$root/tests/SK0722.Tests/SK0722.Tests.vbproj" -nologo -v q
-n=90
-while [ -e /tmp/.X$n-lock ]; do n=$((n + 1)); done
-Xvfb :$n -screen 0 1024x768x24 >/dev/null 2>&1 &
-trap 'kill $!' EXIT
-export DISPLAY=:$n
-sleep 1
+source "$root/stubs/xvfb.sh"
 cd "$root/tests/SK0722.Tests/bin/Debug/net48"
 set +e
 mono ~/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe SK0722.Tests.exe --noheader --inprocess --labels=Before --result=TestResult.xml 2>&1 | tee /tmp/sk0722-tests.txt
