@@ -6,12 +6,14 @@
 '   pw=7220          type into the password form and press OK
 '   msg              print the message box's text ("MSGBOX:…") and close it
 '   report           print the front form's state (header, keys, message, switches, checked boxes)
-' A step whose form is not there yet waits for it.
+' A step whose form is not there yet, or while a dialog of the night chain is open, waits.
 Imports System.Reflection
 
 Public Module Driver
     Private mstrSteps As New Queue(Of String)
     Private mintWait As Integer
+    ''' <summary>手順が操作する画面：起動画面・範囲画面・設定画面・パスワード・メッセージボックス</summary>
+    Private ReadOnly mstrScreens() As String = {"mFrmSK0722", "mFrmプリント範囲", "FrmSK0722_設定", "mFrmPassWord", "MessageBox"}
 
     <STAThread()> Public Sub Main()
         For Each strStep As String In Environment.GetEnvironmentVariable("SK0722_STEPS").Split(";"c)
@@ -59,8 +61,11 @@ Public Module Driver
         subDo(mstrSteps.Dequeue())
     End Sub
 
-    ''' <summary>手順の対象のフォームが有るか</summary>
+    ''' <summary>手順の対象のフォームが有り、夜間処理のダイアログが開いていないか（利用者もその間は操作できない）</summary>
     Private Function fncReady(ByVal strStep As String) As Boolean
+        For Each frm As Form In Application.OpenForms
+            If frm.Visible AndAlso Not mstrScreens.Any(Function(strName) frm.GetType().Name.Contains(strName)) Then Return False
+        Next
         If strStep = "msg" Then Return fncForm("MessageBox") IsNot Nothing
         If strStep.StartsWith("pw=") Then Return fncForm("mFrmPassWord") IsNot Nothing
         Return fncFront() IsNot Nothing AndAlso fncForm("mFrmPassWord") Is Nothing AndAlso fncForm("MessageBox") Is Nothing
