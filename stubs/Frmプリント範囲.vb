@@ -1,7 +1,7 @@
 ' Stand-in for the company's range-entry form (Frmプリント範囲.mFrmプリント範囲) and the structure
 ' types of its definition arrays: lays out the range boxes, check groups and radio groups from the
-' caller's definitions, checks the values when a box is left, and hands function keys, box and
-' group changes back to the caller as events.
+' caller's definitions, checks the values when a box is left, changes the staff member on Ctrl+F1,
+' and hands function keys, box and group changes back to the caller as events.
 Imports System.Globalization
 
 Namespace Frmプリント範囲
@@ -140,6 +140,23 @@ Namespace Frmプリント範囲
         Private Sub CntFP_cntFkey_Down(ByVal e As Integer) Handles CntFP.cntFkey_Down
             If e = 3 Then mblnChk_Cancel = True      'F3:中止
             RaiseEvent Frmプリント範囲_Out(e)
+            If e = 13 Then sub担当者_Change()         'Ctrl+F1:担当者 (after the caller has cleared the message)
+        End Sub
+
+        ''' <summary>Asks for a staff code: one of the settings' company in TANTO becomes glngIni担当者 and header slot 8.</summary>
+        Private Sub sub担当者_Change()
+            Dim strCD As String = InputBox("担当者コードを入力してください。", "担当者").Trim()
+            If strCD = "" Then Exit Sub              'キャンセル
+            Dim objTanto As New clsTANTO.mclsTANTO With {.mcnnMate = mcnnMate, .mintKAISYA = CInt(gobjCommDB.Xml初期設定.Xml会社)}
+            If Long.TryParse(strCD, objTanto.mlngCD) AndAlso objTanto.fncTANTO_Check() Then
+                glngIni担当者 = objTanto.mlngCD
+                CntHP.mcntHP_NAME(8) = Format(glngIni担当者, "00000")
+                CntHP.mcntHP_Disp()
+                CntFP.mcntFPstrMsg = ""
+            Else
+                CntFP.mcntFPstrMsg = "担当者 " & strCD & " は登録されていません。"
+            End If
+            CntFP.cntsubFP_Disp(5)
         End Sub
 #End Region
 

@@ -4,6 +4,7 @@
 '   F12, ^F5         press a function key (^ = Ctrl) on the front form
 '   txt店舗From=abc  type into a box of the range form and leave it
 '   pw=7220          type into the password form and press OK
+'   in=12            type into the input box and press OK
 '   msg              print the message box's text ("MSGBOX:…") and close it
 '   report           print the front form's state (header, keys, message, switches, checked boxes)
 ' A step whose form is not there yet, or while a dialog of the night chain is open, waits.
@@ -12,8 +13,6 @@ Imports System.Reflection
 Public Module Driver
     Private mstrSteps As New Queue(Of String)
     Private mintWait As Integer
-    ''' <summary>手順が操作する画面：起動画面・範囲画面・設定画面・パスワード・メッセージボックス</summary>
-    Private ReadOnly mstrScreens() As String = {"mFrmSK0722", "mFrmプリント範囲", "FrmSK0722_設定", "mFrmPassWord", "MessageBox"}
 
     <STAThread()> Public Sub Main()
         For Each strStep As String In Environment.GetEnvironmentVariable("SK0722_STEPS").Split(";"c)
@@ -61,24 +60,33 @@ Public Module Driver
         subDo(mstrSteps.Dequeue())
     End Sub
 
-    ''' <summary>手順の対象のフォームが有り、夜間処理のダイアログが開いていないか（利用者もその間は操作できない）</summary>
+    ''' <summary>手順 msg・pw=・in= が操作するダイアログ（それ以外の手順は Nothing）</summary>
+    Private Function fncDialog(ByVal strStep As String) As Form
+        If strStep = "msg" Then Return fncForm("MessageBox")
+        If strStep.StartsWith("pw=") Then Return fncForm("mFrmPassWord")
+        If strStep.StartsWith("in=") Then Return Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(frm) frm.Visible AndAlso frm.GetType() Is GetType(Form))
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' 手順の対象のフォームが有り、ほかのダイアログ（夜間処理が開いた画面など）が開いていないか。
+    ''' 利用者もダイアログが開いている間は範囲画面を操作できない。
+    ''' </summary>
     Private Function fncReady(ByVal strStep As String) As Boolean
+        Dim frmDialog As Form = fncDialog(strStep)
         For Each frm As Form In Application.OpenForms
-            If frm.Visible AndAlso Not mstrScreens.Any(Function(strName) frm.GetType().Name.Contains(strName)) Then Return False
+            If frm.Visible AndAlso frm IsNot frmDialog AndAlso Not TypeOf frm Is SK0722.mFrmSK0722 _
+               AndAlso Not TypeOf frm Is Frmプリント範囲.mFrmプリント範囲 AndAlso Not TypeOf frm Is SK0722.FrmSK0722_設定 Then Return False
         Next
-        If strStep = "msg" Then Return fncForm("MessageBox") IsNot Nothing
-        If strStep.StartsWith("pw=") Then Return fncForm("mFrmPassWord") IsNot Nothing
-        Return fncFront() IsNot Nothing AndAlso fncForm("mFrmPassWord") Is Nothing AndAlso fncForm("MessageBox") Is Nothing
+        Return If(frmDialog, fncFront()) IsNot Nothing
     End Function
 
     Private Sub subDo(ByVal strStep As String)
-        Dim frm As Form = fncFront()
+        Dim frm As Form = If(fncDialog(strStep), fncFront())
         If strStep = "msg" Then
-            frm = fncForm("MessageBox")
             Console.WriteLine("MSGBOX:" & CStr(frm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm)))
             fncControls(frm).OfType(Of Button)().First().PerformClick()
-        ElseIf strStep.StartsWith("pw=") Then
-            frm = fncForm("mFrmPassWord")
+        ElseIf strStep.StartsWith("pw=") OrElse strStep.StartsWith("in=") Then
             fncControls(frm).OfType(Of TextBox)().First().Text = strStep.Substring(3)
             CType(frm.AcceptButton, Button).PerformClick()
         ElseIf strStep = "report" Then

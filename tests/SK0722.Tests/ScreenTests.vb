@@ -87,4 +87,14 @@ Imports System.Text
         Assert.AreEqual("00000", app.Ini("Xml担当者"))
         Assert.AreEqual("3", app.Ini("Xml担当Level"))
     End Sub
+
+    <Test()> Public Sub CtrlF1_StaffOfTheCompany_IsLoggedAndSaved_OtherCodesChangeNothing()
+        Exec("INSERT INTO TANTO (KAISYA, CD, LEVELNO) VALUES (1, 42, 1), (2, 43, 1)")
+        Dim app As New App
+        StringAssert.Contains("MSG:担当者 43 は登録されていません。", app.Drive("^F1;in=43;report;F1"))
+        Assert.AreEqual("00001", app.Ini("Xml担当者"))
+        StringAssert.Contains("HP8:00042", app.Drive("^F1;in=42;report;F12;F1"))
+        StringAssert.Contains("担当者 : 42", app.Log)
+        Assert.AreEqual("00042", app.Ini("Xml担当者"))
+    End Sub
 End Class
