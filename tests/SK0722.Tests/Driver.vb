@@ -7,7 +7,7 @@
 '   in=12            type into the input box and press OK
 '   msg              print the message box's text ("MSGBOX:…") and close it
 '   report           print the front form's state (header, keys, message, switches, checked boxes)
-' A step whose form is not there yet, or while a dialog of the night chain is open, waits.
+' A step waits while its form is not there, or while any other dialog (one of the night chain's) is open.
 Imports System.Reflection
 
 Public Module Driver
