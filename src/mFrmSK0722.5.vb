@@ -549,23 +549,6 @@ Partial Public Class mFrmSK0722
             strSQL = strSQL & "            dst.KAISYA = src.KAISYA                " & vbCrLf
             strSQL = strSQL & "        AND dst.TENPO  = src.TENPO                 " & vbCrLf
             strSQL = strSQL & "        AND dst.CD     = src.CD                    " & vbCrLf
-            strSQL = strSQL & "        AND (                                      " & vbCrLf
-            strSQL = strSQL & "                dst.SIIRE  <> src.SIIRE            " & vbCrLf
-            strSQL = strSQL & "             OR dst.DKIN   <> src.DKIN             " & vbCrLf
-            strSQL = strSQL & "             OR dst.DKINS  <> src.DKINS            " & vbCrLf
-            strSQL = strSQL & "             --                                    " & vbCrLf
-            strSQL = strSQL & "             OR dst.SIIRE1 <> src.SIIRE1           " & vbCrLf
-            strSQL = strSQL & "             OR dst.DKIN1  <> src.DKIN1            " & vbCrLf
-            strSQL = strSQL & "             OR dst.DKINS1 <> src.DKINS1           " & vbCrLf
-            strSQL = strSQL & "             OR dst.UKIN1  <> src.UKIN1            " & vbCrLf
-            strSQL = strSQL & "             OR dst.UKINS1 <> src.UKINS1           " & vbCrLf
-            strSQL = strSQL & "             --                                    " & vbCrLf
-            strSQL = strSQL & "             OR dst.SIIRE2 <> src.SIIRE2           " & vbCrLf
-            strSQL = strSQL & "             OR dst.DKIN2  <> src.DKIN2            " & vbCrLf
-            strSQL = strSQL & "             OR dst.DKINS2 <> src.DKINS2           " & vbCrLf
-            strSQL = strSQL & "             OR dst.UKIN2  <> src.UKIN2            " & vbCrLf
-            strSQL = strSQL & "             OR dst.UKINS2 <> src.UKINS2           " & vbCrLf
-            strSQL = strSQL & "        )                                          " & vbCrLf
             strSQL = strSQL & "    )                                              " & vbCrLf
             ' There is no WHEN NOT MATCHED branch, so the statement only updates existing master
             ' rows and never inserts one.
@@ -589,6 +572,23 @@ Partial Public Class mFrmSK0722
             strSQL = strSQL & "          , HENDATE = " & gobjCommDB.mintSYSDATE.ToString & vbCrLf
             strSQL = strSQL & "          , KOSDATE = " & gobjCommDB.mintSYSDATE.ToString & vbCrLf
             strSQL = strSQL & "          , KOSTIME = " & gobjCommDB.mintSYSDATE_Time.ToString & vbCrLf
+            strSQL = strSQL & "      WHERE (                                      " & vbCrLf
+            strSQL = strSQL & "                dst.SIIRE  <> src.SIIRE            " & vbCrLf
+            strSQL = strSQL & "             OR dst.DKIN   <> src.DKIN             " & vbCrLf
+            strSQL = strSQL & "             OR dst.DKINS  <> src.DKINS            " & vbCrLf
+            strSQL = strSQL & "             --                                    " & vbCrLf
+            strSQL = strSQL & "             OR dst.SIIRE1 <> src.SIIRE1           " & vbCrLf
+            strSQL = strSQL & "             OR dst.DKIN1  <> src.DKIN1            " & vbCrLf
+            strSQL = strSQL & "             OR dst.DKINS1 <> src.DKINS1           " & vbCrLf
+            strSQL = strSQL & "             OR dst.UKIN1  <> src.UKIN1            " & vbCrLf
+            strSQL = strSQL & "             OR dst.UKINS1 <> src.UKINS1           " & vbCrLf
+            strSQL = strSQL & "             --                                    " & vbCrLf
+            strSQL = strSQL & "             OR dst.SIIRE2 <> src.SIIRE2           " & vbCrLf
+            strSQL = strSQL & "             OR dst.DKIN2  <> src.DKIN2            " & vbCrLf
+            strSQL = strSQL & "             OR dst.DKINS2 <> src.DKINS2           " & vbCrLf
+            strSQL = strSQL & "             OR dst.UKIN2  <> src.UKIN2            " & vbCrLf
+            strSQL = strSQL & "             OR dst.UKINS2 <> src.UKINS2           " & vbCrLf
+            strSQL = strSQL & "        )                                          " & vbCrLf
         End With
 
         '// SQL実行   

@@ -2,8 +2,9 @@
 ' Stand-in for the Oracle client (System.Data.OracleClient) and for the Oracle server behind it.
 ' Neither can be had here, so these classes keep the names and members the program uses and hand
 ' the work to Npgsql over PostgreSQL 15 with the orafce extension (see pg_compat.sql).
-' The SQL goes to PostgreSQL as written, with one exception: Oracle's old outer join mark (+)
-' is rewritten into LEFT JOINs (OracleCommand.OuterJoinToAnsi). Placeholders stay :NAME.
+' The SQL goes to PostgreSQL as written, with two exceptions: Oracle's old outer join mark (+)
+' is rewritten into LEFT JOINs (OracleCommand.OuterJoinToAnsi), and the WHERE of a MERGE's
+' update moves before its THEN (OracleCommand.MergeWhereToAnsi). Placeholders stay :NAME.
 
 Imports System.Text
 Imports Npgsql
@@ -333,7 +334,7 @@ Namespace System.Data.OracleClient
             If mcnnConnection Is Nothing Then
                 Throw New InvalidOperationException("OracleCommand: Connection is not set.")
             End If
-            Dim cmd As New NpgsqlCommand(OuterJoinToAnsi(mstrCommandText), mcnnConnection.Npgsql)
+            Dim cmd As New NpgsqlCommand(MergeWhereToAnsi(OuterJoinToAnsi(mstrCommandText)), mcnnConnection.Npgsql)
             cmd.CommandType = mintCommandType
             ' A transaction already committed or rolled back is left out (Npgsql then has no
             ' connection for it).
@@ -345,6 +346,43 @@ Namespace System.Data.OracleClient
                 cmd.Parameters.Add(prm.ToNpgsql())
             Next
             Return cmd
+        End Function
+
+        '--------------------------------------------------------------------------------------
+        ' MERGE update condition
+        '
+        ' Oracle puts the condition of the update after its SET list:
+        '     WHEN MATCHED THEN UPDATE SET a = src.a WHERE dst.a <> src.a
+        ' PostgreSQL puts it before THEN:
+        '     WHEN MATCHED AND (dst.a <> src.a) THEN UPDATE SET a = src.a
+        ' The WHERE runs up to the next WHEN of the MERGE or the end. Text without it comes back
+        ' unchanged.
+        '--------------------------------------------------------------------------------------
+        Friend Shared Function MergeWhereToAnsi(ByVal sql As String) As String
+            If Not IsMerge(sql) Then Return sql
+            Dim strUp As String = MaskSql(sql, True)
+            Dim intThen As Integer = -1
+            Dim intWhere As Integer = -1
+            Dim intDepth As Integer = 0
+            Dim i As Integer
+            For i = 0 To strUp.Length - 1
+                Dim c As Char = strUp.Chars(i)
+                If c = "("c Then
+                    intDepth += 1
+                ElseIf c = ")"c Then
+                    intDepth -= 1
+                ElseIf intDepth = 0 Then
+                    If IsWordAt(strUp, i, "WHEN") OrElse c = ";"c Then
+                        If intWhere >= 0 Then Exit For
+                        intThen = If(NextWordIs(strUp, i, "MATCHED"), strUp.IndexOf("THEN", i, StringComparison.Ordinal), -1)
+                    ElseIf intThen >= 0 AndAlso intWhere < 0 AndAlso IsWordAt(strUp, i, "WHERE") Then
+                        intWhere = i
+                    End If
+                End If
+            Next
+            If intWhere < 0 Then Return sql
+            Dim strCond As String = MaskSql(sql, False).Substring(intWhere + 5, i - intWhere - 5)
+            Return sql.Substring(0, intThen) & "AND (" & strCond & ") " & sql.Substring(intThen, intWhere - intThen) & sql.Substring(i)
         End Function
 
         '--------------------------------------------------------------------------------------
