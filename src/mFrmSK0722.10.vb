@@ -235,6 +235,8 @@ Partial Public Class mFrmSK0722
                     End If
                 Next
 
+            Else
+                bolSub = False
             End If
         End With
 
@@ -256,6 +258,8 @@ Partial Public Class mFrmSK0722
                                     ",取得日付 : " & CType(gFrmプリント範囲.txt日付From, TextBox).Text &
                                     ",担当者 : " & Format(CLng(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(8))), "#0") & "," &
                                     "更新件数 : " & Format(gdtbMain.Rows.Count, "#######0"))
+        Else
+            trnOracle.Rollback()
         End If
         gFrmプリント範囲.CntFP.mcntFPstrMsg = "在庫更新終了しました。"
         gFrmプリント範囲.CntFP.cntsubFP_Disp(5)

@@ -209,6 +209,8 @@ Partial Public Class mFrmSK0722
                              ",担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者)), "#0") & _
                              ",更新件数 : " & Format(intTbl_rec, "#######0"))
             End With
+        Else
+            tran.Rollback()
         End If
 
 
@@ -318,6 +320,8 @@ Partial Public Class mFrmSK0722
                                 ",終了範囲日付 : " & Format(intDate, "00000") & _
                                 ",担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者)), "#0"))
                 End With
+            Else
+                blnRtn = False
             End If
         End If
 
@@ -380,6 +384,8 @@ Partial Public Class mFrmSK0722
 
         If (blnRtn) Then
             tran.Commit()
+        Else
+            tran.Rollback()
         End If
 
         Return (blnRtn)

@@ -128,6 +128,8 @@ Partial Public Class mFrmSK0722
                                                          ",対象日付 : " & Format(mintGetDate, "00000000") & "," & _
                                                             "担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(8)), "#0") & "," & _
                                                              "更新件数 : " & Format(mintYoyaku_Co, "#######0"))
+            Else
+                OraTrn.Rollback()
             End If
         End If
 

@@ -1,5 +1,7 @@
 ' Issue "Reserved price changes": 予約売価変更 (BAIHN reservations) and 予約価格変更 (BAIHN_TAX merges),
 ' both for the entered date in a night run with argument 2.
+Imports System.Text.RegularExpressions
+
 <TestFixture()> Public Class PriceChangeTests
     Private ReadOnly mstrToday As String = Format(Today, "yyyyMMdd")
 
@@ -29,6 +31,18 @@
         StringAssert.Contains("予約売価変更処理処理 ,対象日付 : " & mstrToday & ",担当者 : 1,更新件数 : 2", app.Log)
         app.Run("2")
         Assert.AreEqual("8/250/275/120/132", LastSiire(302), "a second run for the date updates the row")
+    End Sub
+
+    <Test()> Public Sub ReservedSellingPrices_AFailingRow_WritesNone_AndF12RunsAgain()
+        ResetDb()
+        Exec("INSERT INTO SYOHN (KAISYA, TENPO, CD, SIIRE, UKINS, UKIN, DKINS, DKIN) VALUES (1, 1, 301, 7, 100, 110, 60, 66), (1, 1, 302, 8, 200, 220, 120, 132)")
+        Exec(String.Format("INSERT INTO BAIHN VALUES (1, 1, 1, 301, {0}, 150, 165, 70, 77), (1, 1, 2, 302, {0}, 250, 275, 0, 0)", mstrToday))
+        Exec("ALTER TABLE SYOHN ADD CHECK (UKINS <> 250) NOT VALID")
+        Dim app As New App
+        app.Drive("F12;F12;F1")
+        Assert.AreEqual("100/110/60/66", Prices("SYOHN", 301))
+        Assert.AreEqual(0, CInt(Scalar("SELECT COUNT(*) FROM LASTSIIRE")))
+        Assert.AreEqual(2, Regex.Matches(app.Log, "夜間処理 異常終了しました。").Count)
     End Sub
 
     <Test()> Public Sub ReservedTaxPrices_MergeIntoSyohnSsyohnAndLastSiire()

@@ -63,4 +63,14 @@
         Assert.AreEqual("99/0/0", Stock(1, 101))
         StringAssert.Contains("在庫取得処理 ,開始取得店舗 : 00002,終了取得店舗 : 00002", app.Log)
     End Sub
+
+    <Test()> Public Sub StockResetFailing_WritesAndLogsNothing_AndTheStepsAfterItRun()
+        Seed("")
+        Exec("ALTER TABLE SYOHN ADD CHECK (ZKOSU <> 0) NOT VALID")
+        Dim app As New App
+        app.Run("2")
+        Assert.AreEqual("99/0/0", Stock(1, 101))
+        StringAssert.DoesNotContain("在庫取得処理 ,", app.Log)
+        StringAssert.Contains("夜間処理 正常終了しました。", app.Log, "the transaction was ended, so the last purchase step runs")
+    End Sub
 End Class

@@ -1,4 +1,6 @@
 ' Issue "Selling-price stock valuation and department cost ratio".
+Imports System.Text.RegularExpressions
+
 <TestFixture()> Public Class ValuationTests
     Private ReadOnly mstrToday As String = Format(Today, "yyyyMMdd")
 
@@ -78,6 +80,18 @@
         Call RunCostRatio("92", 20)
         ' 3/20 の在庫 1000/2000 と 3/21〜12/15 の仕入 1050/2000
         Assert.AreEqual(Math.Round(2050D / 4000D * 100, 2), Ratio(10))
+    End Sub
+
+    <Test()> Public Sub CostRatio_FailingDepartment_WritesNone_FailsTheChain_AndF12RunsAgain()
+        ResetDb("36=1")
+        Exec("INSERT INTO BUMON (KAISYA, CD, GENKARITU) VALUES (1, 10, 55), (1, 20, 55)")
+        Exec("INSERT INTO SITZM VALUES (1, 20261205, 1, 10, 1, 750, 1000), (1, 20261201, 2, 20, 1, 12000, 10000)")
+        Exec("ALTER TABLE BUMON ADD CHECK (GENKARITU < 100) NOT VALID")
+        Dim app As New App
+        app.Drive("txt日付From=2026/12/15;F12;F12;F1")
+        Assert.AreEqual(55D, Ratio(10))
+        StringAssert.DoesNotContain("部門原価率作成処理 ,", app.Log)
+        Assert.AreEqual(2, Regex.Matches(app.Log, "夜間処理 異常終了しました。").Count)
     End Sub
 
     <Test()> Public Sub CostRatio_NoData_IsLoggedAndLeavesBumon()
