@@ -116,6 +116,7 @@ Partial Public Class mFrmSK0722
             .PblnAutoRun = True
             .PintRunDate = w_intGetDate
             .ShowDialog()
+            .Dispose()
 
         End With
 

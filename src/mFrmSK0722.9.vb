@@ -180,7 +180,7 @@ Partial Public Class mFrmSK0722
             Else
                 blnRet = False
             End If
-            blnRet = .Fnc最終仕入書込み()
+            If blnRet = True Then blnRet = .Fnc最終仕入書込み()
         End With
 
         Return blnRet
