@@ -1,4 +1,4 @@
-' Issue "Last purchase": Fnc最終仕入処理_パフォーマンス改善 puts the last three suppliers in the window
+' Last purchase: Fnc最終仕入処理_パフォーマンス改善 puts the last three suppliers in the window
 ' into SYOHN's supplier slots; the OracleClient stand-in turns Oracle's (+) into LEFT JOIN.
 Imports System.Data.OracleClient
 

@@ -1,4 +1,4 @@
-' Issue "Unattended night runs and the programs the chain hands work to".
+' Unattended night runs and the programs the chain hands work to.
 Imports System.Text.RegularExpressions
 
 <TestFixture()> Public Class NightRunTests

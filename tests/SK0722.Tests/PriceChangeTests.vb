@@ -1,4 +1,4 @@
-' Issue "Reserved price changes": 予約売価変更 (BAIHN reservations) and 予約価格変更 (BAIHN_TAX merges),
+' Reserved price changes: 予約売価変更 (BAIHN reservations) and 予約価格変更 (BAIHN_TAX merges),
 ' both for the entered date in a night run with argument 2.
 Imports System.Text.RegularExpressions
 

@@ -1,4 +1,4 @@
-' Issue "Range screen, settings screen and screen definition": the range screen and what hangs on it.
+' Range screen, settings screen and screen definition: the range screen and what hangs on it.
 Imports System.Text
 
 <TestFixture()> Public Class ScreenTests

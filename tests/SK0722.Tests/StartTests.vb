@@ -1,4 +1,4 @@
-' Issue "Build and start SK0722": the program starts as its users start it and shows the range screen.
+' Build and start SK0722: the program starts as its users start it and shows the range screen.
 <TestFixture()> Public Class StartTests
 
     <SetUp()> Public Sub SetUp()

@@ -1,4 +1,4 @@
-' Issue "Stock acquisition": sub在庫取得_実行処理 totals stock per store and product from the movements
+' Stock acquisition: sub在庫取得_実行処理 totals stock per store and product from the movements
 ' and writes it to SYOHN, under the three store-lock settings (SNAME 999/40).
 <TestFixture()> Public Class StockTests
     Private ReadOnly mstrToday As String = Format(Today, "yyyyMMdd")

@@ -1,4 +1,4 @@
-' Issue "Selling-price stock valuation and department cost ratio".
+' Selling-price stock valuation and department cost ratio.
 Imports System.Text.RegularExpressions
 
 <TestFixture()> Public Class ValuationTests
