@@ -593,7 +593,7 @@ Partial Public Class mFrmSK0722
         If w_intKENSU = 0 Then
             gobjCommDB.psbログ出力(gstrPGMID & ",予約価格変更処理 BAIHN_TAXテーブルが存在しないため無処理とする," &
                                        "対象日付 : " & Format(mintGetDate_Tax, "00000000") & "," &
-                                       "担当者 : " & Format(CType(gFrmプリント範囲.CntHP.mcntHP_NAME(8), Long), "#0"))
+                                       "担当者 : " & Format(CType(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者), Long), "#0"))
             Exit Function
         End If
 
@@ -636,14 +636,14 @@ Partial Public Class mFrmSK0722
 
             gobjCommDB.psbログ出力(gstrPGMID & ",予約価格変更処理 正常終了," &
                                        "対象日付 : " & Format(mintGetDate_Tax, "00000000") & "," &
-                                       "担当者 : " & Format(CType(gFrmプリント範囲.CntHP.mcntHP_NAME(8), Long), "#0"))
+                                       "担当者 : " & Format(CType(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者), Long), "#0"))
 
         Else
             mtrnOra_Tax.Rollback()
 
             gobjCommDB.psbログ出力(gstrPGMID & ",予約価格変更処理 異常終了," &
                                        "対象日付 : " & Format(mintGetDate_Tax, "00000000") & "," &
-                                       "担当者 : " & Format(CType(gFrmプリント範囲.CntHP.mcntHP_NAME(8), Long), "#0"))
+                                       "担当者 : " & Format(CType(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者), Long), "#0"))
 
         End If
         gFrmプリント範囲.CntFP.mcntFPstrMsg = "予約価格変更処理終了しました。"

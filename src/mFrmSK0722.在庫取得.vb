@@ -65,7 +65,7 @@ Partial Public Class mFrmSK0722
 
             .subPara_new()
             .gintDataTableNo = 1
-            .gintBaraType = 1         'バラデータ型取得
+            .gintBaraType = C_バラ         'バラデータ型取得
             .gblnFrmDisp = True
             .gintTanaDate = 0
 
@@ -73,8 +73,8 @@ Partial Public Class mFrmSK0722
             .gParaヒント(6).strHinto = " /*+ INDEX(sitzm sitzm_idx_3) */ "
             .gParaヒント(8).strHinto = " /*+ INDEX(idotz idotz_idx_3) */ "
 
-            .gPara基本(3).intGroup = 0
-            .gPara基本(10).intGroup = 1
+            .gPara基本(E_基本.店舗).intGroup = 0
+            .gPara基本(E_基本.商品).intGroup = 1
 
             ' Modes 0 and 2 use the entered date for both ends. Mode 1 uses the day after it. Mode
             ' 3 ignores the entry and uses the clock: before 12:00 yesterday, from 12:00 today.
@@ -83,23 +83,23 @@ Partial Public Class mFrmSK0722
                 Case 0, 2
                     ' Removing the slashes turns yyyy/MM/dd text into the yyyyMMdd number form
                     ' used by modes 1 and 3.
-                    .gPara基本(1).lngFrom = Replace(CType(gFrmプリント範囲.txt日付From, TextBox).Text, "/", "")    '集計日付（自）
-                    .gPara基本(1).lngTo = Replace(CType(gFrmプリント範囲.txt日付From, TextBox).Text, "/", "")    '集計日付（至）
-                    .gPara基本(1).blnWhereFlag = False
+                    .gPara基本(E_基本.日付).lngFrom = Replace(CType(gFrmプリント範囲.txt日付From, TextBox).Text, "/", "")    '集計日付（自）
+                    .gPara基本(E_基本.日付).lngTo = Replace(CType(gFrmプリント範囲.txt日付From, TextBox).Text, "/", "")    '集計日付（至）
+                    .gPara基本(E_基本.日付).blnWhereFlag = False
                 Case 1
                     dtmDate = dtmDate.AddDays(1)
-                    .gPara基本(1).lngFrom = Format(dtmDate, "yyyyMMdd") '集計日付（自）
-                    .gPara基本(1).lngTo = Format(dtmDate, "yyyyMMdd")   '集計日付（至）
-                    .gPara基本(1).blnWhereFlag = False
+                    .gPara基本(E_基本.日付).lngFrom = Format(dtmDate, "yyyyMMdd") '集計日付（自）
+                    .gPara基本(E_基本.日付).lngTo = Format(dtmDate, "yyyyMMdd")   '集計日付（至）
+                    .gPara基本(E_基本.日付).blnWhereFlag = False
                 Case 3
                     If CInt(Format(Now, "HHmm")) < 1200 Then
-                        .gPara基本(1).lngFrom = Format(Now.AddDays(-1), "yyyyMMdd")   '集計日付（自）
-                        .gPara基本(1).lngTo = Format(Now.AddDays(-1), "yyyyMMdd")   '集計日付（至）
-                        .gPara基本(1).blnWhereFlag = False
+                        .gPara基本(E_基本.日付).lngFrom = Format(Now.AddDays(-1), "yyyyMMdd")   '集計日付（自）
+                        .gPara基本(E_基本.日付).lngTo = Format(Now.AddDays(-1), "yyyyMMdd")   '集計日付（至）
+                        .gPara基本(E_基本.日付).blnWhereFlag = False
                     Else
-                        .gPara基本(1).lngFrom = Format(Now, "yyyyMMdd") '集計日付（自）
-                        .gPara基本(1).lngTo = Format(Now, "yyyyMMdd")   '集計日付（至）
-                        .gPara基本(1).blnWhereFlag = False
+                        .gPara基本(E_基本.日付).lngFrom = Format(Now, "yyyyMMdd") '集計日付（自）
+                        .gPara基本(E_基本.日付).lngTo = Format(Now, "yyyyMMdd")   '集計日付（至）
+                        .gPara基本(E_基本.日付).blnWhereFlag = False
                     End If
             End Select
             ' With 99999 any store range may be entered. A range of 0 to 99999 or more drops the
@@ -107,22 +107,22 @@ Partial Public Class mFrmSK0722
             If gintIni処理店舗 = 99999 Then
                 ' CLng throws if either store box holds non-numeric text.
                 If CLng(CLng((CType(gFrmプリント範囲.txt店舗From, TextBox).Text))) = 0 And CLng(CLng((CType(gFrmプリント範囲.txt店舗To, TextBox).Text))) >= 99999 Then
-                    .gPara基本(3).blnWhereFlag = False
+                    .gPara基本(E_基本.店舗).blnWhereFlag = False
                 Else
-                    .gPara基本(3).blnWhereFlag = True
+                    .gPara基本(E_基本.店舗).blnWhereFlag = True
                 End If
-                .gPara基本(3).lngFrom = CType(gFrmプリント範囲.txt店舗From, TextBox).Text
-                .gPara基本(3).lngTo = CType(gFrmプリント範囲.txt店舗To, TextBox).Text
+                .gPara基本(E_基本.店舗).lngFrom = CType(gFrmプリント範囲.txt店舗From, TextBox).Text
+                .gPara基本(E_基本.店舗).lngTo = CType(gFrmプリント範囲.txt店舗To, TextBox).Text
             Else
-                .gPara基本(3).blnWhereFlag = True
-                .gPara基本(3).lngFrom = gintIni処理店舗
-                .gPara基本(3).lngTo = gintIni処理店舗
+                .gPara基本(E_基本.店舗).blnWhereFlag = True
+                .gPara基本(E_基本.店舗).lngFrom = gintIni処理店舗
+                .gPara基本(E_基本.店舗).lngTo = gintIni処理店舗
             End If
-            .gPara基本(10).blnWhereFlag = True
-            .gPara基本(10).lngFrom = 1
+            .gPara基本(E_基本.商品).blnWhereFlag = True
+            .gPara基本(E_基本.商品).lngFrom = 1
             ' With the filter on, group 10 keeps codes from 1 to 99999999999999, so 0 and negative
             ' codes are excluded.
-            .gPara基本(10).lngTo = 99999999999999
+            .gPara基本(E_基本.商品).lngTo = 99999999999999
 
             .gPara取得(1).blnGetFlag = True
             .gPara取得(1).intTotal41 = 1    '件数
@@ -210,8 +210,8 @@ Partial Public Class mFrmSK0722
                 .mintTenpo_S = 0
                 .mintTenpo_E = 0
             Else
-                .mintTenpo_S = gFrm集計明細.gPara基本(3).lngFrom
-                .mintTenpo_E = gFrm集計明細.gPara基本(3).lngTo
+                .mintTenpo_S = gFrm集計明細.gPara基本(E_基本.店舗).lngFrom
+                .mintTenpo_E = gFrm集計明細.gPara基本(E_基本.店舗).lngTo
             End If
             .sub商品_Clear_All()
 
@@ -256,7 +256,7 @@ Partial Public Class mFrmSK0722
                                     "開始取得店舗 : " & Format(gobjSyohn.mintTenpo_S, "00000") &
                                     ",終了取得店舗 : " & Format(gobjSyohn.mintTenpo_E, "00000") &
                                     ",取得日付 : " & CType(gFrmプリント範囲.txt日付From, TextBox).Text &
-                                    ",担当者 : " & Format(CLng(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(8))), "#0") & "," &
+                                    ",担当者 : " & Format(CLng(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者))), "#0") & "," &
                                     "更新件数 : " & Format(gdtbMain.Rows.Count, "#######0"))
         Else
             trnOracle.Rollback()
@@ -284,8 +284,8 @@ Partial Public Class mFrmSK0722
         '********************************************
         With gobjSyohn
             ' CInt throws OverflowException if a store bound exceeds the Integer range.
-            .mintTenpo_S = CInt(gFrm集計明細.gPara基本(3).lngFrom)
-            .mintTenpo_E = CInt(gFrm集計明細.gPara基本(3).lngTo)
+            .mintTenpo_S = CInt(gFrm集計明細.gPara基本(E_基本.店舗).lngFrom)
+            .mintTenpo_E = CInt(gFrm集計明細.gPara基本(E_基本.店舗).lngTo)
 
             .sub商品_Clear_All()
 

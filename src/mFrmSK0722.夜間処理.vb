@@ -56,7 +56,7 @@ Partial Public Class mFrmSK0722
         If mintYoyaku_Co = 0 Then
             gobjCommDB.psbログ出力(gstrPGMID & ",予約売価変更処理処理対象なし ," & _
                                                         "対象日付 : " & Format(mintGetDate, "00000") & "," & _
-                                                          "担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(8)), "#0"))
+                                                          "担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者)), "#0"))
         Else
 
             With gobjSyohn
@@ -126,7 +126,7 @@ Partial Public Class mFrmSK0722
                 OraTrn.Commit()
                 gobjCommDB.psbログ出力(gstrPGMID & ",予約売価変更処理処理 " & _
                                                          ",対象日付 : " & Format(mintGetDate, "00000000") & "," & _
-                                                            "担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(8)), "#0") & "," & _
+                                                            "担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者)), "#0") & "," & _
                                                              "更新件数 : " & Format(mintYoyaku_Co, "#######0"))
             Else
                 OraTrn.Rollback()
@@ -289,7 +289,7 @@ Partial Public Class mFrmSK0722
         If mintBHNZAIHYO_Yoyaku_Co = 0 Then
             gobjCommDB.psbログ出力(gstrPGMID & ",売価在庫評価_予約売価変更処理対象なし ," & _
                                                         "対象日付 : " & Format(mintBHNZAIHYO_GetDate, "00000") & "," & _
-                                                          "担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(8)), "#0"))
+                                                          "担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者)), "#0"))
         Else
 
             With gobjBHNZAIHYO
@@ -402,19 +402,19 @@ Partial Public Class mFrmSK0722
 
             Select Case e
 
-                Case 17     '17:拡張メニュー
+                Case C_F設定     '17:拡張メニュー
                     Dim frmItem As New FrmSK0722_設定
                     frmItem.ShowDialog()
                     frmItem = Nothing
                     .CntFP.cntsubFP_Disp(1)
 
-                Case 1      '終了
+                Case C_F終了      '終了
                     ' Copies the operator from the range form back before both forms close.
                     glngIni担当者 = .glngIni担当者
                     .Close()
                     Me.Close()
 
-                Case 12
+                Case C_F実行
 
                     '実行処理
                     If fnc実行条件チェック() Then Call Sub処理実行()

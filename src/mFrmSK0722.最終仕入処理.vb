@@ -604,7 +604,7 @@ Partial Public Class mFrmSK0722
             ' This log line is inside the Try. If mcntHP_NAME item 8 is not numeric, CLng throws
             ' after the MERGE has already run, and the function returns False. The "00000" format
             ' pads to at least five digits, so the eight-digit dates print in full.
-            gobjCommDB.psbログ出力(gstrPGMID & ",最終仕入処理 ,開始取得店舗 : " & Format(gobjLastSiire.minttenpo_S, "00000") & ",終了取得店舗 : " & Format(gobjLastSiire.mintTenpo_E, "00000") & ",開始範囲日付 : " & Format(gobjLastSiire.mintLDate_S, "00000") & ",終了範囲日付 : " & Format(gobjLastSiire.mintLDate_E, "00000") & ",担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME.Item(8)), "#0") & ",更新件数 : " & intIndex.ToString)
+            gobjCommDB.psbログ出力(gstrPGMID & ",最終仕入処理 ,開始取得店舗 : " & Format(gobjLastSiire.minttenpo_S, "00000") & ",終了取得店舗 : " & Format(gobjLastSiire.mintTenpo_E, "00000") & ",開始範囲日付 : " & Format(gobjLastSiire.mintLDate_S, "00000") & ",終了範囲日付 : " & Format(gobjLastSiire.mintLDate_E, "00000") & ",担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME.Item(HP2_NAME.C_HP_NAME_担当者)), "#0") & ",更新件数 : " & intIndex.ToString)
         Catch Err As Exception
             ' On failure both the error text and the full SQL are logged. Every value is written
             ' into the text, so the logged statement holds the exact values used.

@@ -75,7 +75,7 @@ Partial Public Class mFrmSK0722
             .CntHP.mcntHP_NAME(5) = "端末番号:"
             .CntHP.mcntHP_NAME(6) = Format(gintIni端末, "####0")
             .CntHP.mcntHP_NAME(7) = "担当者:"
-            .CntHP.mcntHP_NAME(8) = Format(glngIni担当者, "####0")
+            .CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者) = Format(glngIni担当者, "####0")
 
             ' mXml画面定義 must already be loaded, because it is read here without a check for
             ' Nothing. A blank printer name leaves slot 11 as mcntHP_Init set it.
@@ -92,60 +92,60 @@ Partial Public Class mFrmSK0722
             .CntFP.mcntFP_Init()
 
             .CntFP.mcntFPintF_FUNC(0) = True
-            .CntFP.mcntFPintF_FUNC(1) = True 'F1
-            .CntFP.mcntFPstrL_NAME(1) = "F1"
-            .CntFP.mcntFPstrB_NAME(1) = "終了"
-            .CntFP.mcntFPcolBColor(1) = System.Drawing.Color.LightCoral
-            .CntFP.mcntFPcolFColor(1) = System.Drawing.Color.Black
+            .CntFP.mcntFPintF_FUNC(C_F終了) = True 'F1
+            .CntFP.mcntFPstrL_NAME(C_F終了) = "F1"
+            .CntFP.mcntFPstrB_NAME(C_F終了) = "終了"
+            .CntFP.mcntFPcolBColor(C_F終了) = System.Drawing.Color.LightCoral
+            .CntFP.mcntFPcolFColor(C_F終了) = System.Drawing.Color.Black
 
-            .CntFP.mcntFPintF_FUNC(3) = True 'F3
-            .CntFP.mcntFPstrL_NAME(3) = "F3"
-            .CntFP.mcntFPstrB_NAME(3) = "中止"
-            .CntFP.mcntFPcolBColor(3) = System.Drawing.Color.LightPink
-            .CntFP.mcntFPcolFColor(3) = System.Drawing.Color.Red
+            .CntFP.mcntFPintF_FUNC(C_F中止) = True 'F3
+            .CntFP.mcntFPstrL_NAME(C_F中止) = "F3"
+            .CntFP.mcntFPstrB_NAME(C_F中止) = "中止"
+            .CntFP.mcntFPcolBColor(C_F中止) = System.Drawing.Color.LightPink
+            .CntFP.mcntFPcolFColor(C_F中止) = System.Drawing.Color.Red
 
-            .CntFP.mcntFPintF_FUNC(5) = False 'F5
-            .CntFP.mcntFPstrL_NAME(5) = "F5"
-            .CntFP.mcntFPstrB_NAME(5) = "表示"
-            .CntFP.mcntFPcolBColor(5) = gcolB表示
-            .CntFP.mcntFPcolFColor(5) = gcolF表示
+            .CntFP.mcntFPintF_FUNC(C_F印刷) = False 'F5
+            .CntFP.mcntFPstrL_NAME(C_F印刷) = "F5"
+            .CntFP.mcntFPstrB_NAME(C_F印刷) = "表示"
+            .CntFP.mcntFPcolBColor(C_F印刷) = gcolB表示
+            .CntFP.mcntFPcolFColor(C_F印刷) = gcolF表示
 
-            .CntFP.mcntFPintF_FUNC(6) = False 'F6
-            .CntFP.mcntFPstrL_NAME(6) = "F6"
-            .CntFP.mcntFPstrB_NAME(6) = "即印字"
-            .CntFP.mcntFPcolBColor(6) = gcolB即印字
-            .CntFP.mcntFPcolFColor(6) = gcolF即印字
+            .CntFP.mcntFPintF_FUNC(C_F即印刷) = False 'F6
+            .CntFP.mcntFPstrL_NAME(C_F即印刷) = "F6"
+            .CntFP.mcntFPstrB_NAME(C_F即印刷) = "即印字"
+            .CntFP.mcntFPcolBColor(C_F即印刷) = gcolB即印字
+            .CntFP.mcntFPcolFColor(C_F即印刷) = gcolF即印字
 
-            .CntFP.mcntFPintF_FUNC(7) = False 'F7
-            .CntFP.mcntFPstrL_NAME(7) = "F7"
-            .CntFP.mcntFPstrB_NAME(7) = "ＰＤＦ"
-            .CntFP.mcntFPcolBColor(7) = gcolBＰＤＦ
-            .CntFP.mcntFPcolFColor(7) = gcolFＰＤＦ
+            .CntFP.mcntFPintF_FUNC(C_FＰＤＦ) = False 'F7
+            .CntFP.mcntFPstrL_NAME(C_FＰＤＦ) = "F7"
+            .CntFP.mcntFPstrB_NAME(C_FＰＤＦ) = "ＰＤＦ"
+            .CntFP.mcntFPcolBColor(C_FＰＤＦ) = gcolBＰＤＦ
+            .CntFP.mcntFPcolFColor(C_FＰＤＦ) = gcolFＰＤＦ
 
-            .CntFP.mcntFPintF_FUNC(8) = False 'F8
-            .CntFP.mcntFPstrL_NAME(8) = "F8"
-            .CntFP.mcntFPstrB_NAME(8) = "ＣＳＶ"
-            .CntFP.mcntFPcolBColor(8) = gcolBＣＳＶ
-            .CntFP.mcntFPcolFColor(8) = gcolFＣＳＶ
+            .CntFP.mcntFPintF_FUNC(C_FＣＳＶ) = False 'F8
+            .CntFP.mcntFPstrL_NAME(C_FＣＳＶ) = "F8"
+            .CntFP.mcntFPstrB_NAME(C_FＣＳＶ) = "ＣＳＶ"
+            .CntFP.mcntFPcolBColor(C_FＣＳＶ) = gcolBＣＳＶ
+            .CntFP.mcntFPcolFColor(C_FＣＳＶ) = gcolFＣＳＶ
 
 
-            .CntFP.mcntFPintF_FUNC(12) = True 'F12
-            .CntFP.mcntFPstrL_NAME(12) = "F12"
-            .CntFP.mcntFPstrB_NAME(12) = "実行"
-            .CntFP.mcntFPcolBColor(12) = System.Drawing.Color.WhiteSmoke
-            .CntFP.mcntFPcolFColor(12) = System.Drawing.Color.DarkGreen
+            .CntFP.mcntFPintF_FUNC(C_F実行) = True 'F12
+            .CntFP.mcntFPstrL_NAME(C_F実行) = "F12"
+            .CntFP.mcntFPstrB_NAME(C_F実行) = "実行"
+            .CntFP.mcntFPcolBColor(C_F実行) = System.Drawing.Color.WhiteSmoke
+            .CntFP.mcntFPcolFColor(C_F実行) = System.Drawing.Color.DarkGreen
 
-            .CntFP.mcntFPintF_FUNC(13) = False 'ctrl+F1
-            .CntFP.mcntFPstrL_NAME(13) = "F1 "
-            .CntFP.mcntFPstrB_NAME(13) = "担当者"
-            .CntFP.mcntFPcolBColor(13) = System.Drawing.Color.LightGray
-            .CntFP.mcntFPcolFColor(13) = System.Drawing.Color.Black
+            .CntFP.mcntFPintF_FUNC(C_F担当) = False 'ctrl+F1
+            .CntFP.mcntFPstrL_NAME(C_F担当) = "F1 "
+            .CntFP.mcntFPstrB_NAME(C_F担当) = "担当者"
+            .CntFP.mcntFPcolBColor(C_F担当) = System.Drawing.Color.LightGray
+            .CntFP.mcntFPcolFColor(C_F担当) = System.Drawing.Color.Black
 
-            .CntFP.mcntFPintF_FUNC(17) = False 'ctrl+F5
-            .CntFP.mcntFPstrL_NAME(17) = "F5 "
-            .CntFP.mcntFPstrB_NAME(17) = "設定"
-            .CntFP.mcntFPcolBColor(17) = System.Drawing.Color.LightGray
-            .CntFP.mcntFPcolFColor(17) = System.Drawing.Color.Black
+            .CntFP.mcntFPintF_FUNC(C_F設定) = False 'ctrl+F5
+            .CntFP.mcntFPstrL_NAME(C_F設定) = "F5 "
+            .CntFP.mcntFPstrB_NAME(C_F設定) = "設定"
+            .CntFP.mcntFPcolBColor(C_F設定) = System.Drawing.Color.LightGray
+            .CntFP.mcntFPcolFColor(C_F設定) = System.Drawing.Color.Black
 
 
             ' C_クラスト is 24, so every CntFP flag array must hold at least 25 entries. The ctrl keys
@@ -161,26 +161,26 @@ Partial Public Class mFrmSK0722
 
             ' This replaces the staff number shown earlier with a zero-padded form, so 12 becomes
             ' "00012". It must come before the second mcntHP_Disp to appear.
-            .CntHP.mcntHP_NAME(8) = Format(glngIni担当者, "00000")
+            .CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者) = Format(glngIni担当者, "00000")
             .CntHP.mcntHP_Disp()
 
 
             ' These Fkey values override the ones copied in the loop above. They must stay after
             ' the loop or they would be overwritten. Keys 13 and 17 end up enabled even though
             ' their FUNC flags were set to False.
-            .Fkey(1) = True
-            .Fkey(3) = True
-            .Fkey(5) = False
-            .Fkey(6) = False
-            .Fkey(7) = False
-            .Fkey(8) = False
-            .Fkey(12) = True
-            .Fkey(13) = True
-            .Fkey(17) = True
+            .Fkey(C_F終了) = True
+            .Fkey(C_F中止) = True
+            .Fkey(C_F印刷) = False
+            .Fkey(C_F即印刷) = False
+            .Fkey(C_FＰＤＦ) = False
+            .Fkey(C_FＣＳＶ) = False
+            .Fkey(C_F実行) = True
+            .Fkey(C_F担当) = True
+            .Fkey(C_F設定) = True
             .subFkey_Function()
-            .gudtチェックボックス項目Data(1).mblnchkNm1_Chk = True
-            .gudtチェックボックス項目Data(1).mblnchkNm2_Chk = True
-            .gudtラジオボックス項目Data(1).mblnchkNm1_Chk = True
+            .gudtチェックボックス項目Data(C_チェック1).mblnchkNm1_Chk = True
+            .gudtチェックボックス項目Data(C_チェック1).mblnchkNm2_Chk = True
+            .gudtラジオボックス項目Data(C_ラジオ1).mblnchkNm1_Chk = True
 
 
             ' This reads the child's radio data, so it must run after the arrays are assigned. It
@@ -215,36 +215,36 @@ Partial Public Class mFrmSK0722
         With gFrmプリント範囲
             ' The period choice is only set when radio group 2 has flag 1. Only the matching Nm
             ' flag is set to True and the others are not cleared, so they must already be False.
-            If .gudtラジオボックス項目Data(2).mintFlag = 1 Then
+            If .gudtラジオボックス項目Data(C_ラジオ2).mintFlag = 1 Then
                 ' In VB, "= Nothing" on a String is also true for "", so an empty command selects
                 ' option 6 as well.
                 If gudtCommandData(1).mstrConnand = Nothing Then
-                    .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                    .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                 ElseIf IsNumeric(gudtCommandData(1).mstrConnand) = False Then
-                    .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                    .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                 ElseIf CInt(gudtCommandData(1).mstrConnand) = 0 Then
-                    .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                    .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                 Else
                     ' CInt rounds fractional text to even, so "2.5" gives 2 and "3.5" gives 4.
                     ' Numeric text outside the Integer range passes IsNumeric, but CInt throws an
                     ' OverflowException on it.
                     Select Case CInt(gudtCommandData(1).mstrConnand)
                         Case 1
-                            .gudtラジオボックス項目Data(2).mblnchkNm1_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm1_Chk = True
                         Case 2
-                            .gudtラジオボックス項目Data(2).mblnchkNm2_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm2_Chk = True
                         Case 3
-                            .gudtラジオボックス項目Data(2).mblnchkNm3_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm3_Chk = True
                         Case 4
-                            .gudtラジオボックス項目Data(2).mblnchkNm4_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm4_Chk = True
                         Case 5
-                            .gudtラジオボックス項目Data(2).mblnchkNm5_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm5_Chk = True
                         Case 6
-                            .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                         ' Any value outside 1-6 falls back to option 6, the same as a missing
                         ' value.
                         Case Else
-                            .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                     End Select
                 End If
             End If

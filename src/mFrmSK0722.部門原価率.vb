@@ -397,7 +397,7 @@ Partial Public Class mFrmSK0722
         With gFrm集計明細
             Call .subPara_new()
             .gintDataTableNo = 1    'テーブル取得選択(1:時間帯別売上データ)
-            .gintBaraType = 1       '0:すべて 1:売単位 2:仕入単位
+            .gintBaraType = C_バラ       '0:すべて 1:売単位 2:仕入単位
             .gblnFrmDisp = True    '画面から呼ばれた時に、True(Else False)
 
             .gintTanaDate = 0
@@ -567,7 +567,7 @@ Partial Public Class mFrmSK0722
         With gFrm集計明細
             Call .subPara_new()
             .gintDataTableNo = 1    'テーブル取得選択(1:時間帯別売上データ)
-            .gintBaraType = 1       '0:すべて 1:売単位 2:仕入単位
+            .gintBaraType = C_バラ       '0:すべて 1:売単位 2:仕入単位
             .gblnFrmDisp = True    '画面から呼ばれた時に、True(Else False)
 
             .gintTanaDate = 0

@@ -57,129 +57,129 @@ Partial Public Class mFrmSK0722
 
         '店舗
         strData = Split(mXml画面定義.Xml店舗, ",")
-        sub各項目定義変換処理(strData, 1)
+        sub各項目定義変換処理(strData, C_店舗)
 
         '年月
         strData = Split(mXml画面定義.Xml年月, ",")
-        sub各項目定義変換処理(strData, 2)
+        sub各項目定義変換処理(strData, C_年月)
 
         '日付
         strData = Split(mXml画面定義.Xml日付, ",")
-        sub各項目定義変換処理(strData, 3)
+        sub各項目定義変換処理(strData, C_日付)
 
         '大分類
         strData = Split(mXml画面定義.Xml大分類, ",")
-        sub各項目定義変換処理(strData, 4)
+        sub各項目定義変換処理(strData, C_大分)
 
         '分類
         strData = Split(mXml画面定義.Xml分類, ",")
-        sub各項目定義変換処理(strData, 5)
+        sub各項目定義変換処理(strData, C_分類)
 
         '部門
         strData = Split(mXml画面定義.Xml部門, ",")
-        sub各項目定義変換処理(strData, 6)
+        sub各項目定義変換処理(strData, C_部門)
 
         '仕入先
         strData = Split(mXml画面定義.Xml仕入先, ",")
-        sub各項目定義変換処理(strData, 7)
+        sub各項目定義変換処理(strData, C_仕入先)
 
         'メーカー
         strData = Split(mXml画面定義.Xmlメーカー, ",")
-        sub各項目定義変換処理(strData, 8)
+        sub各項目定義変換処理(strData, C_メーカー)
 
         '商品
         strData = Split(mXml画面定義.Xml商品, ",")
-        sub各項目定義変換処理(strData, 9)
+        sub各項目定義変換処理(strData, C_商品)
 
         '得意先
         strData = Split(mXml画面定義.Xml得意先, ",")
-        sub各項目定義変換処理(strData, 10)
+        sub各項目定義変換処理(strData, C_得意先)
 
         '担当者
         strData = Split(mXml画面定義.Xml担当者, ",")
-        sub各項目定義変換処理(strData, 11)
+        sub各項目定義変換処理(strData, C_担当者)
 
         'クラス
         strData = Split(mXml画面定義.Xmlクラス, ",")
-        sub各項目定義変換処理(strData, 12)
+        sub各項目定義変換処理(strData, C_クラス)
 
         '委託
         strData = Split(mXml画面定義.Xml委託, ",")
-        sub各項目定義変換処理(strData, 13)
+        sub各項目定義変換処理(strData, C_委託)
 
         'レポート
         strData = Split(mXml画面定義.Xmlレポート, ",")
-        sub各項目定義変換処理(strData, 14)
+        sub各項目定義変換処理(strData, C_レポート)
 
         'レジ
         strData = Split(mXml画面定義.Xmlレジ, ",")
-        sub各項目定義変換処理(strData, 15)
+        sub各項目定義変換処理(strData, C_レジ)
 
         '品番
         strData = Split(mXml画面定義.Xml品番, ",")
-        sub各項目定義変換処理(strData, 16)
+        sub各項目定義変換処理(strData, C_品番)
 
         'カラー(アイテム)
         strData = Split(mXml画面定義.Xmlカラー, ",")
-        sub各項目定義変換処理(strData, 17)
+        sub各項目定義変換処理(strData, C_カラー)
 
         'サイズ(スタイル)
         strData = Split(mXml画面定義.Xmlサイズ, ",")
-        sub各項目定義変換処理(strData, 18)
+        sub各項目定義変換処理(strData, C_サイズ)
 
         '季節
         strData = Split(mXml画面定義.Xml季節, ",")
-        sub各項目定義変換処理(strData, 19)
+        sub各項目定義変換処理(strData, C_季節)
 
         '年月日
         strData = Split(mXml画面定義.Xml年月日, ",")
-        sub各項目定義変換処理(strData, 20)
+        sub各項目定義変換処理(strData, C_年月日)
 
         '年月日2
         strData = Split(mXml画面定義.Xml年月日２, ",")
-        sub各項目定義変換処理(strData, 21)
+        sub各項目定義変換処理(strData, C_年月日２)
 
         '年月日3
         strData = Split(mXml画面定義.Xml年月日３, ",")
-        sub各項目定義変換処理(strData, 22)
+        sub各項目定義変換処理(strData, C_年月日３)
 
         '年月日4
         strData = Split(mXml画面定義.Xml年月日４, ",")
-        sub各項目定義変換処理(strData, 23)
+        sub各項目定義変換処理(strData, C_年月日４)
 
         '---------------- ADD START     2010/03/11 現在在庫取得対応  --------------------
         'チェック1
         strData = Split(mXml画面定義.Xmlチェック1, ",")
-        subチェックボックス定義変換処理(strData, 1)
+        subチェックボックス定義変換処理(strData, C_チェック1)
 
         'チェック2
         strData = Split(mXml画面定義.Xmlチェック2, ",")
-        subチェックボックス定義変換処理(strData, 2)
+        subチェックボックス定義変換処理(strData, C_チェック2)
 
         'ラジオ1
         strData = Split(mXml画面定義.Xmlラジオ1, ",")
-        subラジオボックス定義変換処理(strData, 1)
+        subラジオボックス定義変換処理(strData, C_ラジオ1)
 
         'ラジオ2
         strData = Split(mXml画面定義.Xmlラジオ2, ",")
-        subラジオボックス定義変換処理(strData, 2)
+        subラジオボックス定義変換処理(strData, C_ラジオ2)
         '---------------- ADD END       2010/03/11 現在在庫取得対応  --------------------
 
         '帳票ヘッダー項目A
         strData = Split(mXml画面定義.Xml帳票ヘッダーA, ",")
-        sub帳票ヘッダー項目定義変換処理(strData, 1)
+        sub帳票ヘッダー項目定義変換処理(strData, C_ヘッダー1)
 
         '帳票ヘッダー項目B
         strData = Split(mXml画面定義.Xml帳票ヘッダーB, ",")
-        sub帳票ヘッダー項目定義変換処理(strData, 2)
+        sub帳票ヘッダー項目定義変換処理(strData, C_ヘッダー2)
 
         '帳票ヘッダー項目C
         strData = Split(mXml画面定義.Xml帳票ヘッダーC, ",")
-        sub帳票ヘッダー項目定義変換処理(strData, 3)
+        sub帳票ヘッダー項目定義変換処理(strData, C_ヘッダー3)
 
         '帳票ヘッダー項目D
         strData = Split(mXml画面定義.Xml帳票ヘッダーD, ",")
-        sub帳票ヘッダー項目定義変換処理(strData, 4)
+        sub帳票ヘッダー項目定義変換処理(strData, C_ヘッダー4)
 
         'プリンター名
         gstrPrinterNm = mXml画面定義.Xmlプリンター
@@ -387,7 +387,7 @@ Partial Public Class mFrmSK0722
         End If
         ' Item 16 keeps its initial range as trimmed text, so its from and to values may hold
         ' letters; every other item converts them with CLng, and a non-numeric value there throws.
-        If intI = 16 Then
+        If intI = C_品番 Then
             gudt項目Data(intK).mstrInitFrom = strData(13).Trim()
             gudt項目Data(intK).mstrInitTo = strData(14).Trim()
         Else

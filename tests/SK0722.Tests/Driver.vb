@@ -119,7 +119,7 @@ Public Module Driver
         Dim fp As cntFkeyPanel86.cntFkeyPanel86 = CType(frm.GetType().GetProperty("CntFP", flg).GetValue(frm), cntFkeyPanel86.cntFkeyPanel86)
         Console.WriteLine("TITLE:" & frm.Text)
         For Each de As DictionaryEntry In hp.mcntHP_NAME
-            Console.WriteLine("HP" & de.Key.ToString() & ":" & CStr(de.Value))
+            Console.WriteLine("HP" & Convert.ToInt32(de.Key) & ":" & CStr(de.Value))
         Next
         For ii As Integer = 1 To 24
             If fp.mcntFPintF_FUNC(ii) Then Console.WriteLine("KEY" & ii & ":" & fp.mcntFPstrB_NAME(ii))
