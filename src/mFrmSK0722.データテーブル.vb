@@ -38,7 +38,7 @@ Partial Public Class mFrmSK0722
                 w_intGetDate = Replace(gFrmプリント範囲.txt日付From.Text, "/", "")
             Case 2
                 '1日前に戻す
-                w_dtDateFrom = CDate(w_dtDateFrom).AddDays(-1)
+                w_dtDateFrom = w_dtDateFrom.AddDays(-1)
                 w_intGetDate = Format(w_dtDateFrom, "yyyyMMdd")
             Case 3
                 '実行日時が12時前なら1日前のランクを作成
@@ -95,7 +95,7 @@ Partial Public Class mFrmSK0722
                 w_intGetDate = Replace(gFrmプリント範囲.txt日付From.Text, "/", "")
             Case 2
                 '1日前に戻す
-                w_dtDateFrom = CDate(w_dtDateFrom).AddDays(-1)
+                w_dtDateFrom = w_dtDateFrom.AddDays(-1)
                 w_intGetDate = Format(w_dtDateFrom, "yyyyMMdd")
             Case 3
                 '実行日時が12時前なら1日前の日付で処理

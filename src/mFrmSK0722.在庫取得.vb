@@ -83,8 +83,8 @@ Partial Public Class mFrmSK0722
                 Case 0, 2
                     ' Removing the slashes turns yyyy/MM/dd text into the yyyyMMdd number form
                     ' used by modes 1 and 3.
-                    .gPara基本(E_基本.日付).lngFrom = Replace(CType(gFrmプリント範囲.txt日付From, TextBox).Text, "/", "")    '集計日付（自）
-                    .gPara基本(E_基本.日付).lngTo = Replace(CType(gFrmプリント範囲.txt日付From, TextBox).Text, "/", "")    '集計日付（至）
+                    .gPara基本(E_基本.日付).lngFrom = Replace(gFrmプリント範囲.txt日付From.Text, "/", "")    '集計日付（自）
+                    .gPara基本(E_基本.日付).lngTo = Replace(gFrmプリント範囲.txt日付From.Text, "/", "")    '集計日付（至）
                     .gPara基本(E_基本.日付).blnWhereFlag = False
                 Case 1
                     dtmDate = dtmDate.AddDays(1)
@@ -106,13 +106,13 @@ Partial Public Class mFrmSK0722
             ' store filter. Any other setting filters to the one configured store.
             If gintIni処理店舗 = 99999 Then
                 ' CLng throws if either store box holds non-numeric text.
-                If CLng(CLng((CType(gFrmプリント範囲.txt店舗From, TextBox).Text))) = 0 And CLng(CLng((CType(gFrmプリント範囲.txt店舗To, TextBox).Text))) >= 99999 Then
+                If CLng(gFrmプリント範囲.txt店舗From.Text) = 0 And CLng(gFrmプリント範囲.txt店舗To.Text) >= 99999 Then
                     .gPara基本(E_基本.店舗).blnWhereFlag = False
                 Else
                     .gPara基本(E_基本.店舗).blnWhereFlag = True
                 End If
-                .gPara基本(E_基本.店舗).lngFrom = CType(gFrmプリント範囲.txt店舗From, TextBox).Text
-                .gPara基本(E_基本.店舗).lngTo = CType(gFrmプリント範囲.txt店舗To, TextBox).Text
+                .gPara基本(E_基本.店舗).lngFrom = gFrmプリント範囲.txt店舗From.Text
+                .gPara基本(E_基本.店舗).lngTo = gFrmプリント範囲.txt店舗To.Text
             Else
                 .gPara基本(E_基本.店舗).blnWhereFlag = True
                 .gPara基本(E_基本.店舗).lngFrom = gintIni処理店舗
@@ -172,7 +172,7 @@ Partial Public Class mFrmSK0722
         With gFrm集計明細
             Call sub集計明細_共通項目作成()
 
-            CType(gFrm集計明細, Form).ShowDialog()         'モーダルで指定されたフォームを起動する。
+            .ShowDialog()         'モーダルで指定されたフォームを起動する。
             ' Cancel is checked before the transaction is opened, so a cancelled run leaves no
             ' open transaction.
             If .gblnCancel = False Then
@@ -255,8 +255,8 @@ Partial Public Class mFrmSK0722
             gobjCommDB.psbログ出力(gstrPGMID & ",在庫取得処理 ," &
                                     "開始取得店舗 : " & Format(gobjSyohn.mintTenpo_S, "00000") &
                                     ",終了取得店舗 : " & Format(gobjSyohn.mintTenpo_E, "00000") &
-                                    ",取得日付 : " & CType(gFrmプリント範囲.txt日付From, TextBox).Text &
-                                    ",担当者 : " & Format(CLng(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者))), "#0") & "," &
+                                    ",取得日付 : " & gFrmプリント範囲.txt日付From.Text &
+                                    ",担当者 : " & Format(CLng(gFrmプリント範囲.CntHP.mcntHP_NAME(HP2_NAME.C_HP_NAME_担当者)), "#0") & "," &
                                     "更新件数 : " & Format(gdtbMain.Rows.Count, "#######0"))
         Else
             trnOracle.Rollback()

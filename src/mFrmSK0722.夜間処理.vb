@@ -194,7 +194,6 @@ Partial Public Class mFrmSK0722
     ''' <returns></returns>
     Private Function Fnc予約売価変更処理2() As Boolean
         Dim blnRet As Boolean = True
-        Dim intCo As Integer = 0
         Dim intDate As Integer
         Dim Kakutei As Date
         Kakutei = CDate(gFrmプリント範囲.txt日付From.Text)
@@ -584,7 +583,6 @@ Partial Public Class mFrmSK0722
         Dim Kakutei As Date
         Kakutei = CDate(gFrmプリント範囲.txt日付From.Text)
         Dim blnRet As Boolean = True
-        Dim intCo As Integer = 0
         Dim intDate As Integer
         Select Case mintAutoMode
             Case 0, 2

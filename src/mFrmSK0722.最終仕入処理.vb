@@ -22,7 +22,6 @@ Partial Public Class mFrmSK0722
         Dim dtmCDate As Date                    '// 処理日付
         Dim intIDate As Integer                 '// 処理日付（数値型）
         Dim intIndex As Integer                 '// インデックス
-        Dim intCNT As Integer                   '// 件数
 
         '//------------------------//
         '// 初期処理               //
@@ -32,13 +31,10 @@ Partial Public Class mFrmSK0722
         '// 処理中画面の表示
         dtmCDate = CDate(gFrmプリント範囲.txt日付From.Text)     '　指定された出力先日付を取得する
 
-        '// ハッシュテーブルの値を変更する
-        intCNT = 0
-
         '// 抽出先
         With gFrmプリント範囲
             ' Item 0 of the header table receives the process name before the header is redrawn.
-            .CntHP.mcntHP_NAME.Item(intCNT) = "最終仕入処理"
+            .CntHP.mcntHP_NAME.Item(0) = "最終仕入処理"
             .CntHP.mcntHP_Disp()
         End With
 

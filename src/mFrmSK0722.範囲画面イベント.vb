@@ -365,7 +365,6 @@ Partial Public Class mFrmSK0722
         Dim Fnc処理 As Boolean = True
         Dim dtmDateF As Date
         Dim intDate As Integer
-        Dim intHDD As Integer = 0
 
         ' The text is converted to Date before the mode is checked, so it must parse as a date
         ' even in mode 3, which ignores it. Otherwise an InvalidCastException is thrown.
@@ -416,7 +415,6 @@ Partial Public Class mFrmSK0722
         Dim Fnc処理 As Boolean = True
         Dim dtmDateF As Date
         Dim intDate As Integer
-        Dim intHDD As Integer = 0
 
         dtmDateF = gFrmプリント範囲.txt日付From.Text
 

@@ -17,9 +17,7 @@ Partial Public Class mFrmSK0722
     Private Const C_年月日４T As Integer = 46
 
     Private Function Fnc最終仕入処理() As Boolean
-        Dim strWORK As String
         Dim intDate As Integer
-        Dim intWORK As Integer
         Dim blnRtn As Boolean = True
         ' This initializer runs in every mode, so the From date box must hold a parseable date
         ' even in mode 3, or CDate throws.
@@ -224,11 +222,8 @@ Partial Public Class mFrmSK0722
 
     Private Function Fnc格下格上実行処理() As Boolean
         Dim blnRtn As Boolean = True
-        Dim strWORK As String
         Dim intDate As Integer
-        Dim intWORK As Integer
         Dim dtmWORK As Date = CDate(gFrmプリント範囲.txt日付From.Text)
-        Dim intI As Integer = 0
 
         '処理年月の設定
         Select Case (mintAutoMode)
@@ -265,16 +260,10 @@ Partial Public Class mFrmSK0722
     End Function
 
     Private Function Fnc部門原価率_Main() As Boolean
-        Dim _Dkei As Decimal
-        Dim _Ukei As Decimal
-        Dim _Genka As Decimal
-        Dim strWORK As String
         Dim intDate As Integer
         Dim intDate_S As Integer
-        Dim intWORK As Integer
         Dim blnRtn As Boolean = True
         Dim dtmWORK As Date = CDate(gFrmプリント範囲.txt日付From.Text)
-        Dim intI As Integer = 0
 
         With gFrmプリント範囲
             .CntHP.mcntHP_NAME(0) = "部門原価率作成処理"

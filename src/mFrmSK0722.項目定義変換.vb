@@ -216,10 +216,7 @@ Partial Public Class mFrmSK0722
     ''' Needs at least 31 fields; header N is taken from element N, so element 0 is skipped and
     ''' headers 24 to 30 read elements 24 to 30.
     ''' </summary>
-    Private Sub sub帳票ヘッダー項目定義変換処理(ByVal strData() As String, ByVal intI As Integer)
-        Dim intK As Integer
-
-        intK = intI
+    Private Sub sub帳票ヘッダー項目定義変換処理(ByVal strData() As String, ByVal intK As Integer)
         gudt帳票ヘッダー項目Data(intK).mstrHeaderNm1 = strData(1)
         gudt帳票ヘッダー項目Data(intK).mstrHeaderNm2 = strData(2)
         gudt帳票ヘッダー項目Data(intK).mstrHeaderNm3 = strData(3)
@@ -268,11 +265,7 @@ Partial Public Class mFrmSK0722
     ''' (n - 1), so box 5 uses 23 to 26 and box 6 uses 27 to 30.
     ''' </summary>
     Private Sub subチェックボックス定義変換処理(ByVal strData() As String, _
-                                                      ByVal intI As Integer)
-
-        Dim intK As Integer
-
-        intK = intI
+                                                      ByVal intK As Integer)
 
         gudtチェックボックス項目Data(intK).mintFlag = CInt(strData(1))
         gudtチェックボックス項目Data(intK).mstrGbxNm = strData(2)
@@ -316,11 +309,7 @@ Partial Public Class mFrmSK0722
     ''' button from element 7.
     ''' </summary>
     Private Sub subラジオボックス定義変換処理(ByVal strData() As String, _
-                                                      ByVal intI As Integer)
-
-        Dim intK As Integer
-
-        intK = intI
+                                                      ByVal intK As Integer)
 
         gudtラジオボックス項目Data(intK).mintFlag = CInt(strData(1))
         gudtラジオボックス項目Data(intK).mstrGbxNm = strData(2)
@@ -362,10 +351,7 @@ Partial Public Class mFrmSK0722
     ''' A missing field throws IndexOutOfRangeException, and CInt or CLng throws on non-numeric
     ''' text.
     ''' </summary>
-    Private Sub sub各項目定義変換処理(ByVal strData() As String, ByVal intI As Integer)
-        Dim intK As Integer
-
-        intK = intI
+    Private Sub sub各項目定義変換処理(ByVal strData() As String, ByVal intK As Integer)
 
         gudt項目Data(intK).mstrName = strData(1)
         gudt項目Data(intK).mintFlag = CInt(strData(2))
@@ -387,7 +373,7 @@ Partial Public Class mFrmSK0722
         End If
         ' Item 16 keeps its initial range as trimmed text, so its from and to values may hold
         ' letters; every other item converts them with CLng, and a non-numeric value there throws.
-        If intI = C_品番 Then
+        If intK = C_品番 Then
             gudt項目Data(intK).mstrInitFrom = strData(13).Trim()
             gudt項目Data(intK).mstrInitTo = strData(14).Trim()
         Else
