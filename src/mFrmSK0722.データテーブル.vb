@@ -107,12 +107,12 @@ Partial Public Class mFrmSK0722
                 End If
         End Select
 
-        Dim objSK0722 As SK1093.mFrmSK1093
+        Dim objSK1093 As SK1093.mFrmSK1093
 
         ' A new form is created on every call, so no state carries over from an earlier run.
-        objSK0722 = New SK1093.mFrmSK1093
+        objSK1093 = New SK1093.mFrmSK1093
 
-        With objSK0722
+        With objSK1093
             .PblnAutoRun = True
             .PintRunDate = w_intGetDate
             .ShowDialog()

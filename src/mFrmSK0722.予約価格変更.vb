@@ -4,9 +4,9 @@ Imports System.Data.OracleClient
 Partial Public Class mFrmSK0722
     Inherits System.Windows.Forms.Form
 
-#Region "消費税関連 moudule変数"
+#Region "消費税関連 module変数"
     ' ********************************************************************************
-    '   mouduleレベル変数 - 消費税関連
+    '   moduleレベル変数 - 消費税関連
     ' ********************************************************************************
 #End Region
 

@@ -51,7 +51,7 @@ Partial Public Class mFrmSK0722
 
         '予約訂正データ取得
         mdtbBAIHN.Clear()
-        Sub予約売価所得()
+        Sub予約売価取得()
         mintYoyaku_Co = mdtbBAIHN.Rows.Count
         If mintYoyaku_Co = 0 Then
             gobjCommDB.psbログ出力(gstrPGMID & ",予約売価変更処理処理対象なし ," & _
@@ -79,24 +79,23 @@ Partial Public Class mFrmSK0722
                     .mudtSYOHN(0).mlngCD = Row.Item("JAN")
                     .mudtSYOHN(0).mintTNMTNO = gintIni端末
                     .mudtSYOHN(0).mstrPGMID = gstrPGMID
-                    ' UKINS and UKIN are always written, with the flags at C_カラーF and C_カラーT. The
-                    ' flags at C_サイズF and C_サイズT are set only for a non-zero DKINS or DKIN; a zero
-                    ' leaves that value unassigned.
-                    .mbln有効(C_カラーF) = True
-                    .mbln有効(C_カラーT) = True
+                    ' UKINS and UKIN are always written. The DKINS and DKIN flags are set only for a
+                    ' non-zero DKINS or DKIN; a zero leaves that value unassigned.
+                    .mbln有効(SYOHN_Index.C_UKINS) = True
+                    .mbln有効(SYOHN_Index.C_UKIN) = True
                     .mudtSYOHN(0).mdecUKINS = Row.Item("UKINS")
                     .mudtSYOHN(0).mdecUKIN = Row.Item("UKIN")
                     If CDec(Row.Item("DKINS")) = 0 Then
-                        .mbln有効(C_サイズF) = False
+                        .mbln有効(SYOHN_Index.C_DKINS) = False
                     Else
-                        .mbln有効(C_サイズF) = True
+                        .mbln有効(SYOHN_Index.C_DKINS) = True
                         .mudtSYOHN(0).mdecDKINS = Row.Item("DKINS")
                     End If
 
                     If CDec(Row.Item("DKIN")) = 0 Then
-                        .mbln有効(C_サイズT) = False
+                        .mbln有効(SYOHN_Index.C_DKIN) = False
                     Else
-                        .mbln有効(C_サイズT) = True
+                        .mbln有効(SYOHN_Index.C_DKIN) = True
                         .mudtSYOHN(0).mdecDKIN = Row.Item("DKIN")
                     End If
 
@@ -144,7 +143,7 @@ Partial Public Class mFrmSK0722
     ''' 予約売価取得
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub Sub予約売価所得()
+    Private Sub Sub予約売価取得()
         gobjBaihn.mintKaisya = gintIni会社
         gobjBaihn.Fnc売変適用取得(mdtbBAIHN, 0, 99999, mintGetDate, 0, 999)
     End Sub
@@ -235,7 +234,7 @@ Partial Public Class mFrmSK0722
     ''' 予約売価取得
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub Sub予約売価所得2()
+    Private Sub Sub予約売価取得2()
         gobjBaihn2.mintKaisya = gintIni会社
         gobjBaihn2.Fnc売変適用取得(mdtbBAIHN, 0, 99999, mintGetDate, 0, 999)
     End Sub
@@ -283,7 +282,7 @@ Partial Public Class mFrmSK0722
         End Select
 
         mdtbBHNZAIHYO.Clear()
-        SubBHNZAIHYO_予約売価所得()
+        SubBHNZAIHYO_予約売価取得()
         mintBHNZAIHYO_Yoyaku_Co = mdtbBHNZAIHYO.Rows.Count
         If mintBHNZAIHYO_Yoyaku_Co = 0 Then
             gobjCommDB.psbログ出力(gstrPGMID & ",売価在庫評価_予約売価変更処理対象なし ," & _
@@ -371,7 +370,7 @@ Partial Public Class mFrmSK0722
     ''' 予約売価取得
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub SubBHNZAIHYO_予約売価所得()
+    Private Sub SubBHNZAIHYO_予約売価取得()
         gobjBHNZAIHYO.mintKaisya = gintIni会社
         gobjBHNZAIHYO.Fnc売変適用取得(mdtbBHNZAIHYO, 0, 99999, mintBHNZAIHYO_GetDate)
     End Sub

@@ -148,7 +148,7 @@ Partial Public Class mFrmSK0722
             .CntFP.mcntFPcolFColor(C_F設定) = System.Drawing.Color.Black
 
 
-            ' C_クラスト is 24, so every CntFP flag array must hold at least 25 entries. The ctrl keys
+            ' C_クラスT is 24, so every CntFP flag array must hold at least 25 entries. The ctrl keys
             ' sit at 12+n (ctrl+F1 at 13, ctrl+F5 at 17).
             For ii = 1 To C_クラスT
                 .Fkey(ii) = .CntFP.mcntFPintF_FUNC(ii)

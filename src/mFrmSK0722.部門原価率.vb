@@ -110,14 +110,14 @@ Partial Public Class mFrmSK0722
 
     Private Function Fnc最終仕入_To_Syohn() As Boolean
         Dim udtSYOHN_TBL As udtSYOHN_Main_TBL
-        Dim objteble As clsSYOHN.mclsSYOHN = gobjSyohn
+        Dim objTable As clsSYOHN.mclsSYOHN = gobjSyohn
         Dim blnRtn As Boolean = True
         Dim strSQL_W As String
         Dim intTbl_rec, intROW As Integer
         Dim tran As OracleTransaction
 
 
-        With objteble
+        With objTable
             intTbl_rec = gdtbLastSiire.Rows.Count
             ' Exit Function returns the function's own default, False, not blnRtn. No transaction
             ' is opened in this case.
@@ -145,19 +145,19 @@ Partial Public Class mFrmSK0722
 
 
                 '有効フラグの設定
-                .mbln有効(SYOHN_Index.C_品番T) = True
-                .mbln有効(SYOHN_Index.C_サイズF) = True
-                .mbln有効(SYOHN_Index.C_サイズT) = True
-                .mbln有効(SYOHN_Index.C_年月日２F) = True
-                .mbln有効(SYOHN_Index.C_年月日２T) = True
-                .mbln有効(SYOHN_Index.C_年月日３F) = True
-                .mbln有効(SYOHN_Index.C_年月日３T) = True
-                .mbln有効(SYOHN_Index.C_年月日４F) = True
-                .mbln有効(SYOHN_Index.C_年月日４T) = True
-                .mbln有効(SYOHN_Index.C_仕入店F) = True
-                .mbln有効(SYOHN_Index.C_仕入店T) = True
-                .mbln有効(SYOHN_Index.C_仕入先F) = True
-                .mbln有効(SYOHN_Index.C_仕入先T) = True
+                .mbln有効(SYOHN_Index.C_SIIRE) = True
+                .mbln有効(SYOHN_Index.C_DKINS) = True
+                .mbln有効(SYOHN_Index.C_DKIN) = True
+                .mbln有効(SYOHN_Index.C_SIIRE1) = True
+                .mbln有効(SYOHN_Index.C_UKINS1) = True
+                .mbln有効(SYOHN_Index.C_UKIN1) = True
+                .mbln有効(SYOHN_Index.C_DKINS1) = True
+                .mbln有効(SYOHN_Index.C_DKIN1) = True
+                .mbln有効(SYOHN_Index.C_SIIRE2) = True
+                .mbln有効(SYOHN_Index.C_UKINS2) = True
+                .mbln有効(SYOHN_Index.C_UKIN2) = True
+                .mbln有効(SYOHN_Index.C_DKINS2) = True
+                .mbln有効(SYOHN_Index.C_DKIN2) = True
 
 
                 udtSYOHN_TBL = .mudtSYOHN(0)

@@ -30,19 +30,21 @@ Namespace clsSYOHN
 
     ''' <summary>mbln有効 の番号：SYOHN の n 番目の列（KAISYA = 1）</summary>
     Public Enum SYOHN_Index
-        C_品番T = 32
-        C_サイズF = 35
-        C_サイズT = 36
-        C_年月日２F = 41
-        C_年月日２T = 42
-        C_年月日３F = 43
-        C_年月日３T = 44
-        C_年月日４F = 45
-        C_年月日４T = 46
-        C_仕入店F = 47
-        C_仕入店T = 48
-        C_仕入先F = 49
-        C_仕入先T = 50
+        C_SIIRE = 32
+        C_UKINS = 33
+        C_UKIN = 34
+        C_DKINS = 35
+        C_DKIN = 36
+        C_SIIRE1 = 41
+        C_UKINS1 = 42
+        C_UKIN1 = 43
+        C_DKINS1 = 44
+        C_DKIN1 = 45
+        C_SIIRE2 = 46
+        C_UKINS2 = 47
+        C_UKIN2 = 48
+        C_DKINS2 = 49
+        C_DKIN2 = 50
     End Enum
 
     Public Class mclsSYOHN
